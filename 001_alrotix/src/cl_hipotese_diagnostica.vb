@@ -1,0 +1,70 @@
+Imports System.Web.UI.WebControls
+
+
+Public Class cl_hipotese_diagnostica
+
+    Private Shared Sub adiciona_parametro(ByVal cmd As Common.DbCommand, ByVal nome As String, ByVal valor As String)
+        Dim parametro As Common.DbParameter = cmd.CreateParameter()
+        parametro.ParameterName = nome
+        parametro.Value = If(valor, "")
+        cmd.Parameters.Add(parametro)
+    End Sub
+
+    Shared Function strSQL()
+        Return " SELECT " & _
+              "  ROW_NUMBER() OVER(ORDER BY CIDXDS ASC) AS Row, " & _
+              "CIDXCOD, " & _
+              "CIDXDS, " & _
+              " CASE RegAtivo WHEN 1 THEN 'ATIVO' ELSE 'INATIVO' END AS SITUACAO ,  " & _
+              "AtivacaoDT, " & _
+              "InativacaoDT " & _
+              "FROM CIDX (nolock) "
+    End Function
+
+    Public Shared Function busca_hd(ByVal filtro As String, ByVal nlinha As Integer) As DataTable
+        Dim cmd As Common.DbCommand
+        cmd = Acesso_Dados.CreateCommand
+        cmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0).Item("VALOR") & " tb.* FROM ( " & _
+                            strSQL.ToString & " WHERE CIDXDS LIKE '%' + @filtro + '%') AS tb WHERE tb.row >= " & nlinha & " order by CIDXDS asc"
+        adiciona_parametro(cmd, "@filtro", filtro)
+        Return Acesso_Dados.ExecuteReader(cmd)
+    End Function
+
+    Public Shared Function intBuscaTotalRegistros(ByVal filtro As String, ByVal nlinha As Integer) As DataTable
+        Dim cmd As Common.DbCommand
+        cmd = Acesso_Dados.CreateCommand
+        cmd.CommandText = "SELECT count(*) as valor " & _
+              " FROM ( " & _
+                strSQL.ToString & " WHERE CIDXDS LIKE '%' + @filtro + '%') AS tb"
+        adiciona_parametro(cmd, "@filtro", filtro)
+        Return Acesso_Dados.ExecuteReader(cmd)
+    End Function
+
+    Public Shared Function selecionaRegistro(ByVal x As String) As DataTable
+        Dim cmd As Common.DbCommand
+        cmd = Acesso_Dados.CreateCommand
+        cmd.CommandText = "SELECT *  FROM  CIDX (nolock) WHERE CIDXCOD =@codigo"
+        adiciona_parametro(cmd, "@codigo", x)
+        Return Acesso_Dados.ExecuteReader(cmd)
+    End Function
+
+    Public Shared Function atualizaregistro(ByVal x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String) As Integer
+        Dim cmd As Common.DbCommand
+        cmd = Acesso_Dados.CreateCommand
+        cmd.CommandText = "UPDATE CIDX SET CIDXDS = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE CIDXCOD =@codigo"
+        adiciona_parametro(cmd, "@descricao", descricao)
+        adiciona_parametro(cmd, "@regAtivo", regAtivo)
+        adiciona_parametro(cmd, "@codigo", x)
+        Return Acesso_Dados.ExecuteNoneQuery(cmd)
+    End Function
+
+    Public Shared Function insereregistro(ByVal descricao As String, ByVal regativo As String, cidcod As String) As Integer
+        Dim cmd As Common.DbCommand
+        cmd = Acesso_Dados.CreateCommand
+        cmd.CommandText = "INSERT INTO CIDX (CIDXCOD,CIDXDS, RegAtivo, AtivacaoDT) VALUES (@codigo,@descricao, @regAtivo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        adiciona_parametro(cmd, "@codigo", cidcod)
+        adiciona_parametro(cmd, "@descricao", descricao)
+        adiciona_parametro(cmd, "@regAtivo", regativo)
+        Return Acesso_Dados.ExecuteNoneQuery(cmd)
+    End Function
+End Class
