@@ -77,7 +77,7 @@ Public Class R1ChamadasRecebidas
         Dim muns As String = getMunicipios()
 
         ' The "dd/MM/yyyy" text is parsed with the server culture, so the day must come first.
-        GridRel.DataSource = Relatorio.ChamadosRecebidos(DateTime.Parse("01/01/" & ano), DateTime.Parse("31/12/" & ano), muns)
+        GridRel.DataSource = Classes.Relatorio.ChamadosRecebidos(DateTime.Parse("01/01/" & ano), DateTime.Parse("31/12/" & ano), muns)
         GridRel.DataBind()
 
         'Exibe Coluna Total Por Coluna
@@ -116,7 +116,7 @@ Public Class R1ChamadasRecebidas
             'Carrega Relatório
             Dim muns As String = getMunicipios()
 
-            GridRel.DataSource = Relatorio.ChamadosRecebidos(Convert.ToDateTime(dtInicial), Convert.ToDateTime(dtFinal), muns)
+            GridRel.DataSource = Classes.Relatorio.ChamadosRecebidos(Convert.ToDateTime(dtInicial), Convert.ToDateTime(dtFinal), muns)
             GridRel.DataBind()
 
             'Copia Para Grid Excel

@@ -205,7 +205,7 @@ Public Class R3EnvioVeiculos
 
         Dim Mun As String = getMunicipios()
         Dim Veic As String = getVeiculos()
-        tbGrid = Relatorio.EnvioVeiculos(box_municipio_selecionado.Items.Count, dd_unidadeMovel.SelectedValue.ToString, RelTp, DtInicioPadrao, DtFinalPadrao, Mun, Veic)
+        tbGrid = Classes.Relatorio.EnvioVeiculos(box_municipio_selecionado.Items.Count, dd_unidadeMovel.SelectedValue.ToString, RelTp, DtInicioPadrao, DtFinalPadrao, Mun, Veic)
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
 
@@ -266,7 +266,7 @@ Public Class R3EnvioVeiculos
 
             Dim Mun As String = getMunicipios()
             Dim Veic As String = getVeiculos()
-            tbGrid = Relatorio.EnvioVeiculos(box_municipio_selecionado.Items.Count, dd_unidadeMovel.SelectedValue.ToString, RelTp,
+            tbGrid = Classes.Relatorio.EnvioVeiculos(box_municipio_selecionado.Items.Count, dd_unidadeMovel.SelectedValue.ToString, RelTp,
                                              Convert.ToDateTime(dtInicio), Convert.ToDateTime(dtFinal), Mun, Veic)
             GridRel.DataSource = tbGrid
             GridRel.DataBind()

@@ -30,7 +30,7 @@ Public Class R6TempoResposta
         Dim pIbge As String = dd_municipio.SelectedValue.ToString ' Pega Municipio Selecionado
         ' Only "mes" groups by month; any other value groups by period.
         Dim pGroupMes As Boolean = CType(IIf(rd_dateType.Text = "mes", True, False), Boolean) 'Filtrar por Mes ou Periodo
-        tbGrid = Relatorio.TempoResposta(1, RelFiltro.DtInicioPadrao, RelFiltro.DtFinalPadrao, pIbge, pGroupMes)
+        tbGrid = Classes.Relatorio.TempoResposta(1, RelFiltro.DtInicioPadrao, RelFiltro.DtFinalPadrao, pIbge, pGroupMes)
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
 
@@ -78,7 +78,7 @@ Public Class R6TempoResposta
             lb_aviso.Visible = False
             Dim pIbge As String = dd_municipio.SelectedValue.ToString ' Pega Municipio Selecionado
             Dim pGroupMes As Boolean = CType(IIf(rd_dateType.Text = "mes", True, False), Boolean) ' Filtrar por Mes ou Periodo
-            tbGrid = Relatorio.TempoResposta(1, pDtInicial, pDtFinal, pIbge, pGroupMes)
+            tbGrid = Classes.Relatorio.TempoResposta(1, pDtInicial, pDtFinal, pIbge, pGroupMes)
             GridRel.DataSource = tbGrid
             GridRel.DataBind()
 

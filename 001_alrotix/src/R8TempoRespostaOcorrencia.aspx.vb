@@ -37,7 +37,7 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
         Dim mun As String = dd_municipio.SelectedValue.ToString()
 
 
-        tbGrid = Relatorio.TempoRespostaOcorrencia(1, dtInicio, dtFinal, mun, "")     ' carrega o grid do relatório
+        tbGrid = Classes.Relatorio.TempoRespostaOcorrencia(1, dtInicio, dtFinal, mun, "")     ' carrega o grid do relatório
 
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
@@ -97,7 +97,7 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
 
         Dim mun As String = dd_municipio.SelectedValue.ToString()
 
-        tbGrid = Relatorio.TempoRespostaOcorrencia(1, dtInicio, dtFinal, mun, ocorrencia)     ' carrega o grid do relatório
+        tbGrid = Classes.Relatorio.TempoRespostaOcorrencia(1, dtInicio, dtFinal, mun, ocorrencia)     ' carrega o grid do relatório
 
         GridRel.DataSource = tbGrid
         GridRel.DataBind()

@@ -33,7 +33,7 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
 
         dtInicio = Today.ToString
         dtFinal = Today.AddDays(1)
-        tbGrid = Relatorio.UsuarioLogs(dtInicio, dtFinal, "0")     ' carrega o grid do relatório
+        tbGrid = Classes.Relatorio.UsuarioLogs(dtInicio, dtFinal, "0")     ' carrega o grid do relatório
 
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
@@ -94,7 +94,7 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
 
         Dim perfil As String = dd_perfil.SelectedValue.ToString()
 
-        tbGrid = Relatorio.UsuarioLogs(Convert.ToDateTime(dtInicio), Convert.ToDateTime(dtFinal), dd_perfil.SelectedValue)     ' carrega o grid do relatório
+        tbGrid = Classes.Relatorio.UsuarioLogs(Convert.ToDateTime(dtInicio), Convert.ToDateTime(dtFinal), dd_perfil.SelectedValue)     ' carrega o grid do relatório
 
         GridRel.DataSource = tbGrid
         GridRel.DataBind()

@@ -92,7 +92,7 @@ Public Class R2ChamadasTipo
             getTituloRel(tipoRel)
             Dim listaMunicipios As String
             listaMunicipios = getMunicipios()
-            GridRel.DataSource = Relatorio.ChamadosRecebidosPorTipo(box_municipio_selecionado.Items.Count, tipoRel, Convert.ToDateTime(dtInicio), Convert.ToDateTime(dtFinal), listaMunicipios)
+            GridRel.DataSource = Classes.Relatorio.ChamadosRecebidosPorTipo(box_municipio_selecionado.Items.Count, tipoRel, Convert.ToDateTime(dtInicio), Convert.ToDateTime(dtFinal), listaMunicipios)
             GridRel.DataBind()
             GridExcel.DataSource = GridRel.DataSource
             GridExcel.DataBind()
@@ -214,7 +214,7 @@ Public Class R2ChamadasTipo
         Dim ano As String = String.Format("{0:yyyy}", DateTime.Now)
         Dim listaMunicipios As String = getMunicipios()
         getTituloRel(5)
-        GridRel.DataSource = Relatorio.ChamadosRecebidosPorTipo(box_municipio_selecionado.Items.Count, 5, DateTime.Parse("01/01/" + ano), DateTime.Parse("31/12/" + ano), listaMunicipios)
+        GridRel.DataSource = Classes.Relatorio.ChamadosRecebidosPorTipo(box_municipio_selecionado.Items.Count, 5, DateTime.Parse("01/01/" + ano), DateTime.Parse("31/12/" + ano), listaMunicipios)
 
 
         GridRel.DataBind()
