@@ -15,7 +15,7 @@ Public Class Alterar_Senha
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         If Not IsPostBack Then
             Try
-                HiddenFieldidUser.Value = Session("usuario").ToString.Trim
+                HiddenFieldidUser.Value = Session("OperadorID1").ToString.Trim
 
                 Call carregar()
             Catch
@@ -54,7 +54,7 @@ Public Class Alterar_Senha
     End Sub
 
     Private Function usuarioSessao() As String
-        Dim usuario As Object = Session("usuario")
+        Dim usuario As Object = Session("OperadorID1")
         If usuario Is Nothing Then
             Return Nothing
         End If
@@ -65,7 +65,7 @@ Public Class Alterar_Senha
         Dim resultado = False
         Dim linkR = ConfigurationManager.ConnectionStrings("SQLConnectionString").ToString
         Dim conR = New SqlClient.SqlConnection(linkR)
-        Session("usuario") = Nothing
+        Session("OperadorID1") = Nothing
         Dim sqlstring As String = " UPDATE OPERADORESDADOS SET LOGADO = 0, OPERADOR_RAMAL=NULL WHERE OPERADORID = @USUARIOID  DELETE FROM OPERADORESLOGADOS WHERE OPERADORID =  @USUARIOID  UPDATE  OPERADORESLOGS SET LOGSAIDT = @DATAPARAM  WHERE  MOVIMENTACAODTHR =(SELECT  TOP 1 MOVIMENTACAODTHR FROM OPERADORESLOGS WHERE OPERADORID = @USUARIOID ORDER BY MOVIMENTACAODTHR DESC) "
         Dim sqlupClass As New SqlCommand(sqlstring, conR) With {.CommandType = CommandType.Text}
         Dim data_executa = DateTime.Now

@@ -105,8 +105,7 @@ Public Class CorrigeFila
     Protected Sub bt_fixFila_rad_Click(sender As Object, e As EventArgs) Handles bt_fixFila_rad.Click
         If IsNumeric(lb_nu_ocorrencia.Text) Then
             ocorrenciaId = lb_nu_ocorrencia.Text
-            ' CInt overflows above 2,147,483,647, while the doctor queue passes an Int64.
-            If manut.CorrigirFilaRadio(CInt(ocorrenciaId)) Then
+            If manut.CorrigirFilaRadio(CLng(ocorrenciaId)) Then
                 div_conteudo.Visible = False
                 div_aviso.Visible = True
                 div_aviso.Attributes.Item("class") = "col-sm-12 text-center label-success"

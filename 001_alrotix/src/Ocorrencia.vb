@@ -289,7 +289,7 @@ Public Class ocorrencia
                     If maxTempoTempo <= 6 Then
                         .Parameters.Add("@ATIVO", SqlDbType.Int)
                         .Parameters("@ATIVO").Value = isGrau.GRAU1
-                    ElseIf maxTempoTempo = 8 Then
+                    ElseIf maxTempoTempo <= 8 Then
                         .Parameters.Add("@ATIVO", SqlDbType.Int)
                         .Parameters("@ATIVO").Value = isGrau.GRAU2
                     ElseIf maxTempoTempo > 8 Then
@@ -609,7 +609,7 @@ Public Class ocorrencia
     ''' <param name="descEventoInicio"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function verificaTempoResposta(ByVal Ocorrencia As Integer?,
+    Public Shared Function verificaTempoResposta(ByVal Ocorrencia As Long?,
                                                  ByVal codUsuario As Integer?,
                                                  ByVal descEventoInicio As Integer?) As SqlDataReader
 
@@ -628,7 +628,7 @@ Public Class ocorrencia
         conn = Conexao.AbreConexao()
         With New SqlClient.SqlCommand(strSQL, conn)
             .CommandType = CommandType.Text
-            .Parameters.Add("@OCORRENCIA_ID", SqlDbType.Int)
+            .Parameters.Add("@OCORRENCIA_ID", SqlDbType.BigInt)
             .Parameters("@OCORRENCIA_ID").Value = Ocorrencia
             Return .ExecuteReader()
         End With
@@ -1133,7 +1133,7 @@ Public Class ocorrencia
                     .CommandText = strSql.ToString
                     .CommandType = CommandType.Text
                     .Parameters.Clear()
-                    .Parameters.Add("@OcorrenciaID", SqlDbType.Int).Value = OcorrenciaID
+                    .Parameters.Add("@OcorrenciaID", SqlDbType.BigInt).Value = OcorrenciaID
                     .Parameters.Add("@VitimaID", SqlDbType.Int).Value = Convert.ToInt32(dt.Rows(i).Item("VitimaID").ToString)
                     .Parameters.Add("@OrigemDTHR", SqlDbType.DateTime).Value = agora
                     .Parameters.Add("@OperadorDestino", SqlDbType.Int).Value = Convert.ToInt32(usuarioID)
@@ -1623,7 +1623,7 @@ Public Class ocorrencia
 
     End Function
 
-    Public Shared Sub Relaciona_Ocorrencia(ByVal OcorrenciaID As Long, ByVal Relac_Oco As Integer, ByVal usuarioID As Integer)   'Relacionar Ocorrência
+    Public Shared Sub Relaciona_Ocorrencia(ByVal OcorrenciaID As Long, ByVal Relac_Oco As Long, ByVal usuarioID As Integer)   'Relacionar Ocorrência
 
         Dim cmd As DbCommand = Acesso_Dados.CreateCommand()
         cmd.CommandText = "Insert into RelacionaOcorrencias (OcorrenciaP, OcorrenciaS,OperadorID, RegistroDT) values (" & OcorrenciaID & "," & Relac_Oco & "," & usuarioID & ",'" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"

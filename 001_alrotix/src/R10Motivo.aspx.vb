@@ -227,7 +227,7 @@ Public Class R10Motivo
 
         DtInicio = "01/01/" & agora
         DtFinal = "31/12/" & agora
-        tbGrid = Classes.Relatorio.MotivoGenero(DtInicio, DtFinal, municipios, 0, Convert.ToInt32(dd_genero.SelectedValue))
+        tbGrid = Classes.Relatorio.MotivoGenero(DtInicio, DtFinal, municipios, 0, dd_genero.SelectedValue)
 
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
@@ -297,7 +297,7 @@ Public Class R10Motivo
             motivoID = 0
         End If
 
-        tbGrid = Classes.Relatorio.MotivoGenero(sDataInicio, sDataFinal, municipios, motivoID, Convert.ToInt32(dd_genero.SelectedValue))
+        tbGrid = Classes.Relatorio.MotivoGenero(sDataInicio, sDataFinal, municipios, motivoID, dd_genero.SelectedValue)
 
         GridRel.DataSource = tbGrid
         GridRel.DataBind()

@@ -214,6 +214,8 @@ Public Class R7TempoRespostaDetalhado
         ' Municipio
         dd_municipio.DataSource = Classes.RelFiltro.CarregaMunicipiosTempoResposta(dtInicio, dtFinal)
         dd_municipio.DataBind()
+        dd_municipio.Items.Add(New ListItem("TODOS", CStr(0)))
+        dd_municipio.SelectedValue = CStr(0)
     End Sub
 
 #End Region

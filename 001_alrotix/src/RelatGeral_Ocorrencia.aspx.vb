@@ -127,10 +127,8 @@ Public Class RelatGeral_Ocorrencia
     ''' followed by the occurrence address. Last, it appends one block per victim to TB1. Sections
     ''' reuse ds table names, so each one clears its table after reading it.
     ''' </summary>
-    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, Me.Load
-        ' The report is built only on postback. A first request renders the page with its labels
-        ' and tables empty.
-        If Me.Page.IsPostBack Then
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Not Me.Page.IsPostBack Then
             ' Ocorrencia holds a Long, so only digits reach the SQL strings built from it below. A
             ' non-numeric OcorrenciaID makes CLng raise InvalidCastException before any query
             ' runs.

@@ -11,6 +11,7 @@ Partial Public Class adm
         If Not Page.IsPostBack Then
             Dim dt As DataTable
             Dim strIP As String
+            If CStr(Session("OperadorID1")) = "" Then Response.Redirect("~/Login.aspx")
             If Not Session("OperadorID1").ToString = "" Then
                 dr = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID1"))
                 If dr.Rows.Count > 0 Then
@@ -60,7 +61,7 @@ Partial Public Class adm
         If CStr(Session("OcorrenciaID")) = "" Then
             sair.Sair(Session("OperadorID1"))
             Session.Clear()
-            Response.Redirect("Default.aspx")
+            Response.Redirect("~/Administrativo/Default.aspx")
         Else
             script = "Ocorrência Aberta !!!"
             ScriptManager.RegisterClientScriptBlock(Me.Page, Page.GetType, "mensagem", "alert('" & script & "');i=0", True)

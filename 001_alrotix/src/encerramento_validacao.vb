@@ -233,9 +233,7 @@ Public Class encerramento_validacao
         Dim blnHistorico As Boolean
 
         For Each row As DataRow In ocorrencias.Rows
-            ' CInt limits ids to the Int32 range even though callers pass Long; larger ids
-            ' overflow here.
-            Dim ocorrenciaFilha As Integer = CInt(row("OcorrenciaP"))
+            Dim ocorrenciaFilha As Long = CLng(row("OcorrenciaP"))
             objcmd.CommandText = "Select SolicitacaoID,VeiculoSeq,StatusEnvio,CancelTP From FORMEQUIPE_SolicitacaoVeiculo where OcorrenciaID = " & ocorrenciaFilha & " and (StatusEnvio='0' or StatusEnvio='1' or StatusEnvio='4')"
             objds = Acesso_Dados.ExecuteReader(objcmd)
 

@@ -70,9 +70,7 @@ Public Class ficha_ocorrencia
       dr.Clear()
       'OPERADOR
       Dim strOPERADOR As String = Nothing
-      ' The operator name in the header comes from this fixed argument, independent of the session
-      ' user read above.
-      dr = cl_ficha.busca_operador("252")
+      dr = cl_ficha.busca_operador(strOperadorID)
       If dr.Rows.Count > 0 Then
         strOPERADOR = dr.Rows(0).Item("operadorapelido").ToString
       Else

@@ -57,13 +57,13 @@ Public Class ficha_ocorrenciaM
         ' call row is found, so an unknown id still prints its number with empty fields.
         lbl_numOcorrencia.Text = idOcorrencia.ToString
 
-        CarregaDadosFicha(CInt(idOcorrencia))
+        CarregaDadosFicha(idOcorrencia)
     End Sub
 
     ''' <summary>
     ''' Fills every label and literal on the page, in page order, for the given call id.
     ''' </summary>
-    Private Sub CarregaDadosFicha(OcoCodId As Integer)
+    Private Sub CarregaDadosFicha(OcoCodId As Long)
 
         Dim m_Itens As New ClFicha
 

@@ -177,14 +177,14 @@ Public Class manut
         comUpdate.Parameters.Add("@agora", SqlDbType.DateTime).Value = DateTime.Now
 
         comInsert.CommandType = CommandType.Text
-        comInsert.Parameters.Add("@ocorrenciaId", SqlDbType.Int).Value = ocorrenciaId
+        comInsert.Parameters.Add("@ocorrenciaId", SqlDbType.BigInt).Value = ocorrenciaId
         comInsert.Parameters.Add("@vitimaId", SqlDbType.Int).Value = vitimaId
         comInsert.Parameters.Add("@agora", SqlDbType.DateTime).Value = DateTime.Now
         comInsert.Parameters.Add("@operadorId", SqlDbType.Int).Value = operadorId
 
         Try
-            comUpdate.ExecuteReader()
-            comInsert.ExecuteReader()
+            comUpdate.ExecuteNonQuery()
+            comInsert.ExecuteNonQuery()
 
             Return True
         Catch ex As Exception
@@ -195,7 +195,7 @@ Public Class manut
         End Try
     End Function
 
-    Friend Shared Function CorrigirFilaRadio(ByVal ocorrenciaId As Integer) As Boolean
+    Friend Shared Function CorrigirFilaRadio(ByVal ocorrenciaId As Long) As Boolean
         Dim sbUpdate As New System.Text.StringBuilder
 
         sbUpdate.AppendLine("UPDATE")
@@ -209,7 +209,7 @@ Public Class manut
         Dim comUpdate As New SqlCommand(sbUpdate.ToString, cn)
 
         comUpdate.CommandType = CommandType.Text
-        comUpdate.Parameters.Add("@ocorrenciaId", SqlDbType.Int).Value = ocorrenciaId
+        comUpdate.Parameters.Add("@ocorrenciaId", SqlDbType.BigInt).Value = ocorrenciaId
 
         Try
             comUpdate.ExecuteReader()

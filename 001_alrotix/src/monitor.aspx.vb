@@ -32,7 +32,7 @@ Partial Public Class monitor
             txt_dtFinal.Text = txt_DtFim.Replace("-", "/")
             Dim txt_DtFim_Rel As String = DataHr.FormataData(DateTime.Now.ToString())
             txt_dtFinal_rel.Text = txt_DtFim_Rel.Replace("-", "/")
-            If CStr(Session("OperadorID1").ToString) = "" Then
+            If CStr(Session("OperadorID1")) = "" Then
                 Response.Redirect("~/login.aspx")
                 Return
             End If

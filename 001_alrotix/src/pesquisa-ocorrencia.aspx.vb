@@ -59,7 +59,7 @@ Partial Public Class pesquisa_ocorrencia
         strDataIni = Fdata(txt_Ini_Dia.Text, txt_Ini_Mes.Text, txt_Ini_Ano.Text)
         strDataFim = Fdata(txt_Fim_Dia.Text, txt_Fim_Mes.Text, txt_Fim_Ano.Text)
 
-        If strDataIni > strDataFim Or strDataFim > Now Or IsDate(strDataIni) = False Or IsDate(strDataFim) = False Then
+        If Not IsDate(strDataIni) OrElse Not IsDate(strDataFim) OrElse CDate(strDataIni) > CDate(strDataFim) OrElse CDate(strDataFim) > Now Then
             Dim msg As String = "Data Inconsistente !!!"
             System.Web.UI.ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "mensagem", "alert('" + msg + "');", True)
             Exit Sub
@@ -83,7 +83,7 @@ Partial Public Class pesquisa_ocorrencia
         strDataIni = Fdata(txt_Ini_Dia.Text, txt_Ini_Mes.Text, txt_Ini_Ano.Text)
         strDataFim = Fdata(txt_Fim_Dia.Text, txt_Fim_Mes.Text, txt_Fim_Ano.Text)
 
-        If strDataIni > strDataFim Or strDataFim > Now Or IsDate(strDataIni) = False Or IsDate(strDataFim) = False Then
+        If Not IsDate(strDataIni) OrElse Not IsDate(strDataFim) OrElse CDate(strDataIni) > CDate(strDataFim) OrElse CDate(strDataFim) > Now Then
             Dim msg As String = "Data Inconsistente !!!"
             System.Web.UI.ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "mensagem", "alert('" + msg + "');", True)
             Exit Sub
@@ -161,7 +161,7 @@ Partial Public Class pesquisa_ocorrencia
         strDataIni = Fdata(txt_Ini_Dia.Text, txt_Ini_Mes.Text, txt_Ini_Ano.Text)
         strDataFim = Fdata(txt_Fim_Dia.Text, txt_Fim_Mes.Text, txt_Fim_Ano.Text)
 
-        If strDataIni > strDataFim Or strDataFim > Now Or IsDate(strDataIni) = False Or IsDate(strDataFim) = False Then
+        If Not IsDate(strDataIni) OrElse Not IsDate(strDataFim) OrElse CDate(strDataIni) > CDate(strDataFim) OrElse CDate(strDataFim) > Now Then
             Dim msg As String = "Data Inconsistente !!!"
             System.Web.UI.ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "mensagem", "alert('" + msg + "');", True)
             Exit Sub

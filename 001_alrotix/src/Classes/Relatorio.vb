@@ -1112,7 +1112,7 @@ Public Class Relatorio
         Return dt
     End Function
 
-    Friend Shared Function MotivoGenero(ByVal dataInicial As Date, ByVal dataFinal As Date, ByVal municipiosIN As String, ByVal motivoID As Integer, ByVal generoID As Integer) As DataTable
+    Friend Shared Function MotivoGenero(ByVal dataInicial As Date, ByVal dataFinal As Date, ByVal municipiosIN As String, ByVal motivoID As Integer, ByVal generoID As String) As DataTable
         Dim sqlQuery As New StringBuilder
         ' One row per municipality plus 'zTOTAL'. Each occurrence counts once per Vitimas row, and
         ' occurrences without a matching Tipo or Motivo row drop out.
@@ -1140,7 +1140,7 @@ Public Class Relatorio
             sqlQuery.AppendLine("AND (Ocorrencia.motivoID = @motivoID)")
         End If
 
-        If generoID <> 0 Then
+        If generoID <> "0" Then
             sqlQuery.AppendLine("AND (TBS_Sexo.SexoCOD = @generoID)")
         End If
 
@@ -1165,8 +1165,8 @@ Public Class Relatorio
             cmd.Parameters.Add("@motivoID", SqlDbType.Int).Value = motivoID
         End If
 
-        If generoID <> 0 Then
-            cmd.Parameters.Add("@generoID", SqlDbType.Decimal).Value = generoID
+        If generoID <> "0" Then
+            cmd.Parameters.Add("@generoID", SqlDbType.NVarChar).Value = generoID
         End If
 
         Dim dt As New DataTable
