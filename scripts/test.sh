@@ -5,9 +5,8 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build alrotix.sln -nologo -v q
-for s in db web; do
-  if [ -x scripts/$s.sh ] || [ -f scripts/$s.sh ]; then bash scripts/$s.sh start; fi
-done
+bash scripts/db.sh start
+bash scripts/web.sh start
 runner="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 set +e
 mono "$runner" tests/alrotix.Tests/bin/Debug/net48/alrotix.Tests.dll -parallel none | tee .test.log

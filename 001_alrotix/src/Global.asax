@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="alrotix.Global_asax" %>
