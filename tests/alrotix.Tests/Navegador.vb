@@ -13,6 +13,13 @@ Public Class Navegador
     Public Property Url As String
     Public Property Html As String
     Public Property Status As Integer
+
+    ''' <summary>The page as a reader sees it: entities such as &amp;#199; decoded.</summary>
+    Public ReadOnly Property Texto As String
+        Get
+            Return WebUtility.HtmlDecode(Html)
+        End Get
+    End Property
     Public Property Cabecalhos As WebHeaderCollection
 
     Public Function Abre(caminho As String) As String

@@ -52,4 +52,18 @@ Public Module Ocorrencias
         Return veiculoID
     End Function
 
+    ''' <summary>
+    ''' Gives the occurrence what the records join to: type, motive, origin, street type, address and
+    ''' requester (SOLICITANTE TESTE).
+    ''' </summary>
+    Public Sub Completa(ocorrenciaID As Long)
+        Dim tipo = CriaItem("Tipo", "TipoDS")
+        Dim motivo = CriaItem("Motivo", "MotivoDS")
+        Dim origem = CriaItem("OrigemOco", "OrigemOcoDS")
+        Banco.Executa("IF NOT EXISTS (SELECT 1 FROM TBS_TP_Logradouro WHERE Cod = 1) INSERT INTO TBS_TP_Logradouro (Cod, Logradouro, Abreviatura, RegAtivo) VALUES (1, 'RUA', 'R', 1)")
+        Banco.Executa("UPDATE Ocorrencia SET TipoID = @t, MotivoID = @m, OrigemOcoCOD = @o, LogradouroTP = 1, Logradouro = 'DAS FLORES', Numero = '10', Bairro = 'CENTRO' WHERE OcorrenciaID = @id " &
+                      "INSERT INTO Solicitante (OcorrenciaID, SolicitanteNM, TelefoneDDD, TelefoneNM, MunicipioID) SELECT OcorrenciaID, 'SOLICITANTE TESTE', TelefoneDDD, TelefoneNM, MunicipioID FROM Ocorrencia WHERE OcorrenciaID = @id",
+                      "@t", tipo, "@m", motivo, "@o", origem, "@id", ocorrenciaID)
+    End Sub
+
 End Module
