@@ -2,11 +2,12 @@
 # Starts (or stops) the database the project runs on: PostgreSQL plus the SQL Server stand-in
 # (stubs/SqlServer), a TDS endpoint on 127.0.0.1:1433 that runs the project's T-SQL on PostgreSQL.
 # Usage: scripts/db.sh [start|stop|status|reset]   (idempotent; reset = empty database, schema files reloaded)
-# Logs: .run/sqlserver.log (stand-in, schema loading), .run/pg/server.log (PostgreSQL).
+# Logs: .run/sqlserver.log (stand-in, schema loading), $PGDATA/server.log (PostgreSQL).
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 RUN=$ROOT/.run
-PGDATA=$RUN/pg
+# Outside the work tree, so that user postgres can reach it wherever the tree lies; one per tree.
+PGDATA=${PGDATA:-/tmp/alrotix-pg-$(echo "$ROOT" | md5sum | cut -c1-8)}
 PGPORT=5433
 TDSPORT=${TDSPORT:-1433}
 PIDFILE=$RUN/sqlserver.pid

@@ -5,6 +5,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 dotnet build alrotix.sln -nologo -v q
+bash 001_alrotix/copy-lib.sh >/dev/null
 bash scripts/db.sh start
 bash scripts/web.sh start
 echo "alrotix: http://127.0.0.1:8080/login.aspx"

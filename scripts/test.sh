@@ -5,6 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build alrotix.sln -nologo -v q
+bash 001_alrotix/copy-lib.sh >/dev/null
 bash scripts/db.sh start
 bash scripts/web.sh start
 runner="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"

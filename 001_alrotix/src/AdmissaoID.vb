@@ -54,7 +54,10 @@ Module AdmissaoID
 
             ' Keeps only the last four digits: 7 becomes "0007" and 12345 becomes "2345".
             intGerador = Right("0000" & Incremento, 4)
-            Return Ano & DiaAno & intGerador & AdmissaoDV(Ano & DiaAno & intGerador, Unidade)
+            ' A sequence whose check digit would be X is skipped: the next one is taken instead.
+            Dim DV As String = AdmissaoDV(Ano & DiaAno & intGerador, Unidade)
+            If DV = "X" Then Return GeraAdmissaoID(Unidade)
+            Return Ano & DiaAno & intGerador & DV
 
         Catch
         Finally
@@ -105,11 +108,7 @@ Module AdmissaoID
                     finalStr = "X"
                 End If
 
-                If UCase(finalStr) <> UCase("x") Then
-                    AdmissaoDV = finalStr
-                Else
-                    GeraAdmissaoID(Unidade)
-                End If
+                AdmissaoDV = finalStr
             End If
         Else
             AdmissaoDV = False

@@ -55,10 +55,11 @@ Module Gera_CNS
             Max = ds.Tables("TAS").Rows(0)("CNSSEQ")
             Cod_Tipo_Terc = ds.Tables("TAS").Rows(0)("NTAS")
             ds.Tables("TAS").Clear()
-            SQL = "UPDATE OBS_TAS SET CNSSEQ = '" & Right("0000000" & (Max + 1), 7) & "'"
+            SQL = "UPDATE OBS_TAS SET CNSSEQ = '" & Right("0000000" & (Max + 1), 7) & "' WHERE UNICODUNID = @UNICODUNID"
             cn.Open()
             cl.Connection = cn
             cl.CommandText = SQL
+            cl.Parameters.AddWithValue("@UNICODUNID", UNICODUNID)
             cl.ExecuteNonQuery()
             If CNSTP = 0 Then
                 CNSP = "9" & Cod_Tipo_Terc & Max
@@ -86,7 +87,7 @@ Module Gera_CNS
         CNSAux = Mid(CNSPROV, 2, 13) '- Remove primeiro numero e digito
         AuxB = "8" & CNSAux
 
-        Digito = CalcDigito(CNSPROV, UNICODUNID, "1")
-        ConvertCNS = CNSPROV & Digito
+        Digito = CalcDigito(AuxB, UNICODUNID, "1")
+        ConvertCNS = AuxB & Digito
     End Function
 End Module

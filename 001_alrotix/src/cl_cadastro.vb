@@ -279,7 +279,7 @@ Public Class ro
 
     Public Shared Function ro_Cadastro_Lista_ProfissionalTP() As DataTable
         Dim SQLStmt As Common.DbCommand = Acesso_Dados.CreateCommand()
-        SQLStmt.CommandText = "SELECT * From ProfissionalTP where regativo='1' AND ProfissionalExibe='P' or ProfissionalExibe='D' order by ProfissionalDS"
+        SQLStmt.CommandText = "SELECT * From ProfissionalTP where regativo='1' AND (ProfissionalExibe='P' or ProfissionalExibe='D') order by ProfissionalDS"
         ro_Cadastro_Lista_ProfissionalTP = Acesso_Dados.ExecuteReader(SQLStmt)
     End Function
 

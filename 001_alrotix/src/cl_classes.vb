@@ -40,7 +40,9 @@ Public Class cl_motivo_ocorrencia
     Public Shared Function atualizaregistro(x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String, codtipo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "UPDATE Motivo SET MotivoDS = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE MotivoID =" & x
+        objcmd.CommandText = "UPDATE Motivo SET MotivoDS = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & ", TipoID = @codtipo  WHERE MotivoID =" & x
+        Dim objparam As Data.Common.DbParameter = objcmd.CreateParameter()
+        objparam.ParameterName = "@codtipo" : objparam.Value = codtipo : objcmd.Parameters.Add(objparam)
 
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
@@ -131,7 +133,7 @@ Public Class cl_noticia
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
         objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE NOTICIADS LIKE '%" & filtro & "%') AS tb" &
-                             " WHERE tb.row >= " & nlinha & " order by NOTICIACOD asc"
+                             " WHERE tb.row >= " & nlinha & " order by NOTICIADS asc"
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -205,7 +207,7 @@ Public Class cl_operador_sistema
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT ProfissionalDS,ProfissionalTP From ProfissionalTP where regativo='1' AND ProfissionalExibe='O' or ProfissionalExibe='D' order by ProfissionalDS"
+        objcmd.CommandText = "SELECT ProfissionalDS,ProfissionalTP From ProfissionalTP where regativo='1' AND (ProfissionalExibe='O' or ProfissionalExibe='D') order by ProfissionalDS"
 
         Return (Acesso_Dados.ExecuteReader(objcmd))
     End Function
@@ -297,7 +299,7 @@ Public Class cl_perfil
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
         objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE PERFILNM LIKE '%" & filtro & "%') AS tb" &
-                             " WHERE tb.row >= " & nlinha & " order by PERFILCOD asc"
+                             " WHERE tb.row >= " & nlinha & " order by PERFILNM asc"
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 

@@ -53,9 +53,9 @@ Public Class cl_veiculo_propriedade
     Public Shared Function busca_registro(ByVal filtro As String, ByVal nlinha As Integer) As DataTable
         Dim objcmd As Common.DbCommand = Acesso_Dados.CreateCommand
         ' Rows are kept from Row nlinha upward, numbered by description. TOP then takes the first
-        ' page-size rows of those by PROPRIEDADECOD, so returned rows follow code order.
+        ' page-size rows of those in the same description order.
         objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " & strSQL().ToString & " WHERE PROPRIEDADEDS LIKE '%' + @filtro + '%') AS tb WHERE tb.row >= " & nlinha &
-            " order by PROPRIEDADECOD asc"
+            " order by PROPRIEDADEDS asc"
         AdicionaParametro(objcmd, "@filtro", filtro)
 
         Return Acesso_Dados.ExecuteReader(objcmd)

@@ -12,7 +12,7 @@ Public Class Operador_senha
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Page.IsPostBack = False Then
 
-            lb_userId.Text = Session("OperadorID1").ToString
+            lb_userId.Text = CStr(Session("OperadorID1"))
         End If
     End Sub
 

@@ -13,7 +13,7 @@ Public Class usuario_sair
             ' Unlike Sair, this leaves Operador_Ramal unchanged. The value returned is what
             ' ExecuteNoneQuery reports for this second command only.
             cmd.CommandText = "UPDATE  OperadoresLogs " & _
-                            "SET LogSaiDT = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "' WHERE  MovimentacaoDTHR =(SELECT  TOP 1 MovimentacaoDTHR FROM OperadoresLogs WHERE OperadorID = @usuarioID ORDER BY MovimentacaoDTHR DESC) " & _
+                            "SET LogSaiDT = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "' WHERE  MovimentacaoDTHR =(SELECT  TOP 1 MovimentacaoDTHR FROM OperadoresLogs WHERE OperadorID = @usuarioID ORDER BY MovimentacaoDTHR DESC) AND OperadorID = @usuarioID " & _
                               "delete From OperadoresLogados Where OperadorID =@usuarioID"
             AdicionaParametro(cmd, "@usuarioID", usuarioID)
 

@@ -1,0 +1,62 @@
+<%@ Page Title="R2 - Chamadas por Tipo" Language="C#" MasterPageFile="~/Relatorios.Master" AutoEventWireup="true" Inherits="alrotix.R2ChamadasTipo" %>
+<asp:Content ID="ContentHead" ContentPlaceHolderID="HeadRel" runat="server">
+</asp:Content>
+<asp:Content ID="ContentFiltros" ContentPlaceHolderID="ConteudoRel" runat="server">
+    <h4>Relatório de Chamadas Recebidas por Tipo</h4>
+    <div class="filtros">
+        <table>
+            <tr>
+                <td>
+                    Data inicial<br />
+                    <asp:TextBox ID="tx_dtInicial" runat="server" CssClass="form-control input-sm" placeholder="dd/mm/aaaa" MaxLength="10" AutoPostBack="true" OnTextChanged="tx_Data_TextChanged" />
+                </td>
+                <td>
+                    Data final<br />
+                    <asp:TextBox ID="tx_dtFinal" runat="server" CssClass="form-control input-sm" placeholder="dd/mm/aaaa" MaxLength="10" AutoPostBack="true" OnTextChanged="tx_Data_TextChanged" />
+                </td>
+                <td>
+                    Tipo de chamada<br />
+                    <asp:DropDownList ID="DropDownListTipo" runat="server" CssClass="form-control input-sm">
+                        <asp:ListItem Value="1" Text="Todas" />
+                        <asp:ListItem Value="2" Text="Atendimento com envio de unidade móvel" />
+                        <asp:ListItem Value="3" Text="Atendimento com orientação médica" />
+                        <asp:ListItem Value="4" Text="Trote" />
+                        <asp:ListItem Value="5" Text="Outros" Selected="True" />
+                    </asp:DropDownList>
+                </td>
+            </tr>
+        </table>
+        <table class="picker">
+            <tr>
+                <td>
+                    Municípios<br />
+                    <asp:ListBox ID="box_municipio" runat="server" SelectionMode="Multiple" Rows="8" DataTextField="Municipio" DataValueField="Cod_Municipio" />
+                </td>
+                <td>
+                    <br />
+                    <asp:Button ID="bt_todos_municipio" runat="server" Text="Todos &gt;&gt;" OnClick="bt_todos_municipio_Click" />
+                    <asp:Button ID="bt_insere_municipio" runat="server" Text="&gt;" OnClick="bt_insere_municipio_Click" />
+                    <asp:Button ID="bt_remove_municipio" runat="server" Text="&lt;" OnClick="bt_remove_municipio_Click" />
+                    <asp:Button ID="bt_nenhum_municipio" runat="server" Text="&lt;&lt; Nenhum" OnClick="bt_nenhum_municipio_Click" />
+                </td>
+                <td>
+                    Municípios selecionados<br />
+                    <asp:ListBox ID="box_municipio_selecionado" runat="server" SelectionMode="Multiple" Rows="8" DataTextField="Municipio" DataValueField="Cod_Municipio" />
+                </td>
+            </tr>
+        </table>
+        <asp:Button ID="bt_pesquisar" runat="server" Text="Pesquisar" OnClick="bt_pesquisar_Click" />
+        <asp:Label ID="lb_aviso" runat="server" CssClass="alert-danger" Visible="false" />
+    </div>
+</asp:Content>
+<asp:Content ID="ContentRelatorio" ContentPlaceHolderID="PlaceRelatorio" runat="server">
+    <h4><asp:Literal ID="LiteralCaptionRel" runat="server" /></h4>
+    <asp:Label ID="lb_periodo" runat="server" />
+    <asp:Button ID="btnExportExcel" runat="server" Text="Exportar para Excel" OnClick="btnExportExcel_Click" />
+    <asp:GridView ID="GridRel" runat="server" CssClass="grid" AutoGenerateColumns="true" AllowPaging="true" PageSize="40"
+        EmptyDataText="Nenhum registro encontrado."
+        OnPageIndexChanging="OnPaging" OnRowDataBound="GridRel_RowDataBound" OnDataBound="GridRel_DataBound">
+    </asp:GridView>
+    <asp:GridView ID="GridExcel" runat="server" AutoGenerateColumns="true" Visible="false">
+    </asp:GridView>
+</asp:Content>
