@@ -229,12 +229,12 @@ public sealed class Session : IDisposable
 
     List<Tok> Names(string sql) => Rewrite.Tokenize(sql);
 
-    Tok Subst(Tok t, Scope scope)
+    Tok Subst(Tok t, Scope scope, Func<string> empty = null)
     {
         if (t.K == TK.Var)
         {
             if (!scope.Vars.TryGetValue(t.T, out var v)) throw new SqlError(137, $"Must declare the scalar variable \"{t.T}\".", 15);
-            return new Tok(TK.Raw, Rewrite.Literal(v));
+            return new Tok(TK.Raw, empty != null && v.Value is "" ? empty() : Rewrite.Literal(v));
         }
         return new Tok(TK.Raw, t.T.ToUpperInvariant() switch
         {
@@ -267,9 +267,41 @@ public sealed class Session : IDisposable
         var toks = Rewrite.Tokenize(sql);
         rw = Rewrite.Statement(toks, t => Subst(t, scope), db, Columns);
         ResultSet last = null;
-        foreach (var s in rw.Sql) last = Execute(s, rw, out _) ?? last;
+        foreach (var s in rw.Sql) last = Execute(s, rw, sql, scope, out _) ?? last;
         return last;
     }
+
+    /// <summary>Runs one rewritten statement. SQL Server converts an empty string to 0 where it meets a
+    /// number (int column = N'', INSERT of N'' into int); PostgreSQL refuses ''. When it does (22P02) and
+    /// the statement has ''-valued variables, PostgreSQL is asked which types it infers for them (each
+    /// as a $n placeholder, PREPAREd) and the statement runs again with 0 for the numeric ones.</summary>
+    ResultSet Execute(string pgSql, Rewritten rw, string sql, Scope scope, out long affected)
+    {
+        try { return Execute(pgSql, rw, out affected); }
+        catch (SqlError e) when (e.PgState == "22P02" && rw.Sql.Count == 1 && EmptyAsZero(sql, scope) is { } again)
+        { return Execute(again, rw, out affected); }
+    }
+
+    string EmptyAsZero(string sql, Scope scope)
+    {
+        int n = 0;
+        var probe = Rewrite.Statement(Rewrite.Tokenize(sql), t => Subst(t, scope, () => "$" + ++n), db, Columns);
+        if (n == 0 || probe.Sql.Count != 1) return null;
+        string[] types;
+        try
+        {
+            using (var c = new NpgsqlCommand("PREPARE tsql_probe AS " + probe.Sql[0], pg)) c.ExecuteNonQuery();
+            using (var c = new NpgsqlCommand("SELECT parameter_types::text[] FROM pg_prepared_statements WHERE name = 'tsql_probe'; DEALLOCATE tsql_probe", pg))
+                types = (string[])c.ExecuteScalar();
+        }
+        catch (PostgresException) { return null; }
+        if (types.Length != n || !types.Any(Zero)) return null;
+        int k = 0;
+        return Rewrite.Statement(Rewrite.Tokenize(sql), t => Subst(t, scope, () => Zero(types[k++]) ? "0" : "''"), db, Columns).Sql[0];
+    }
+
+    // types to which SQL Server converts '' as 0 (decimal/numeric refuse it there too)
+    static bool Zero(string pgType) => pgType is "integer" or "bigint" or "smallint" or "real" or "double precision" or "boolean";
 
     bool Plain(string sql, Scope scope, TokenWriter tw)
     {
@@ -282,7 +314,7 @@ public sealed class Session : IDisposable
         foreach (var s in rw.Sql)
         {
             ResultSet rs; long affected;
-            try { rs = Execute(s, rw, out affected); }
+            try { rs = Execute(s, rw, sql, scope, out affected); }
             catch (SqlError e) when (e.Number == 2714 && (s.StartsWith("CREATE INDEX", StringComparison.OrdinalIgnoreCase) || s.StartsWith("CREATE UNIQUE INDEX", StringComparison.OrdinalIgnoreCase)))
             {
                 throw new SqlError(1913, $"The operation failed because an index or statistics with name{e.Message[(e.Message.IndexOf(" named") + 6)..e.Message.IndexOf(" in the database")]} already exists.");
@@ -376,7 +408,7 @@ public sealed class Session : IDisposable
             affected = r.RecordsAffected;
             return last;
         }
-        catch (PostgresException e) { throw Translate(e); }
+        catch (PostgresException e) { var x = Translate(e); x.PgState = e.SqlState; throw x; }
         catch (NpgsqlException e) { throw new SqlError(50000, e.Message); }
     }
 

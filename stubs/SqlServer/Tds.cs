@@ -34,6 +34,7 @@ public sealed class Val
 public sealed class SqlError : Exception
 {
     public int Number; public byte State = 1, Class = 16;
+    public string PgState;        // SQLSTATE when PostgreSQL raised it
     public SqlError(int number, string msg, byte cls = 16) : base(msg) { Number = number; Class = cls; }
 }
 
