@@ -112,7 +112,7 @@ Public Class MonitoramentoTests
         nav.Abre("pesquisa-ocorrencia-operacao.aspx?operadorID1=" & operadorID)
         nav.Clica("lnk_pesquisa", Campos("txt_Ini_Dia", dia.Day.ToString, "txt_Ini_Mes", dia.Month.ToString, "txt_Ini_Ano", dia.Year.ToString,
                                          "txt_Fim_Dia", dia.Day.ToString, "txt_Fim_Mes", dia.Month.ToString, "txt_Fim_Ano", dia.Year.ToString,
-                                         "txt_telefoneNM", telefone))
+                                         "txt_telefoneDDD", "11", "txt_telefoneNM", telefone))
         Assert.Contains("ficha-ocorrencia.aspx?ocorrenciaID=" & id, nav.Html)
 
         nav.Abre("ficha-ocorrencia.aspx?ocorrenciaID=" & id)

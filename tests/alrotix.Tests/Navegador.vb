@@ -98,7 +98,7 @@ Public Class Navegador
         If form IsNot Nothing Then
             req.Method = "POST"
             req.ContentType = "application/x-www-form-urlencoded"
-            Dim corpo = String.Join("&", form.Select(Function(kv) Uri.EscapeDataString(kv.Key) & "=" & Uri.EscapeDataString(If(kv.Value, ""))))
+            Dim corpo = String.Join("&", form.Select(Function(kv) WebUtility.UrlEncode(kv.Key) & "=" & WebUtility.UrlEncode(If(kv.Value, ""))))
             Dim bytes = Encoding.UTF8.GetBytes(corpo)
             Using s = req.GetRequestStream()
                 s.Write(bytes, 0, bytes.Length)
