@@ -399,10 +399,9 @@ Public Class RelatGeral_Ocorrencia
                 Dim TD7 = New TableCell
                 Dim tplogr1 = ds.Tables("Solicitante").Rows(0)("LogradouroTP").ToString()
 
-                ' tplogr1 is text compared with the number 0, so Visual Basic first converts it to
-                ' a number. The column must therefore hold numeric text. A null arrives as an
-                ' empty string, which does not convert and raises InvalidCastException.
-                If tplogr1 <> 0 Then
+                ' tplogr1 is text; Val reads a null (empty string) as 0, so a requester without a
+                ' street type prints none instead of failing the conversion.
+                If Val(tplogr1) <> 0 Then
                     strSQL = "Select * From TBS_TP_Logradouro where COD =?"
                     objCmd.SelectCommand.CommandText = strSQL
                     objCmd.SelectCommand.Connection = objConn
@@ -447,7 +446,7 @@ Public Class RelatGeral_Ocorrencia
                 ' Uses the same numeric conversion as tplogr1. The code is concatenated into the
                 ' SQL, Rows(0) expects a matching municipality, and mun1 is then reused for the
                 ' display text 'Name - '.
-                If mun1 <> 0 Then
+                If Val(mun1) <> 0 Then
                     strSQL = "Select * From TBS_Municipios_IBGE where COD_Municipio =" & mun1 & ""
                     objCmd.SelectCommand.CommandText = strSQL
                     objCmd.SelectCommand.Connection = objConn

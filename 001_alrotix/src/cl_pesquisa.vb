@@ -22,7 +22,7 @@ Public Class cl_pesquisa
 
         If Trim(strTelefoneDDD) <> "" And Trim(strTelefoneNM) <> "" And operadorID <> "0" Then
             strSQL = "SELECT DISTINCT ROW_NUMBER() OVER(ORDER BY dthr DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
-                    & " FROM (Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID) INNER JOIN PosicaoOcorrencias ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
+                    & " FROM (Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID) INNER JOIN (SELECT DISTINCT OcorrenciaID, OperadorDestino FROM PosicaoOcorrencias) PosicaoOcorrencias ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
                     & " INNER JOIN CLASSIFICACAO_RISCO (nolock) on CLASSIFICACAO_RISCO.riscocod = Ocorrencia.riscocod " _
                     & "WHERE (((Ocorrencia.DtHr) >= @dataInicial) and ((Ocorrencia.DtHr) <= @dataFinal) AND ((Ocorrencia.TelefoneDDD)=@telefoneDDD) AND ((Ocorrencia.TelefoneNM)=@telefoneNM) AND ((PosicaoOcorrencias.OperadorDestino)=@operadorID)) " & strAux
 
@@ -34,7 +34,7 @@ Public Class cl_pesquisa
 
         ElseIf (Trim(strTelefoneDDD) = "" Or Trim(strTelefoneNM) = "") And operadorID <> "0" Then
             strSQL = "SELECT DISTINCT ROW_NUMBER() OVER(ORDER BY dthr DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
-                    & " FROM (Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID) INNER JOIN PosicaoOcorrencias ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
+                    & " FROM (Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID) INNER JOIN (SELECT DISTINCT OcorrenciaID, OperadorDestino FROM PosicaoOcorrencias) PosicaoOcorrencias ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
                     & " INNER JOIN CLASSIFICACAO_RISCO (nolock) on CLASSIFICACAO_RISCO.riscocod = Ocorrencia.riscocod " _
                     & "WHERE ( ((Ocorrencia.DtHr) >= @dataInicial) and ((Ocorrencia.DtHr) <= @dataFinal) AND ((PosicaoOcorrencias.OperadorDestino)=@operadorID)) " & strAux
 

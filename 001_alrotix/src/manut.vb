@@ -157,16 +157,16 @@ Public Class manut
         sbInsert.AppendLine("   txtOrigem,")
         sbInsert.AppendLine("   txtDestino,")
         sbInsert.AppendLine("   RegistroDT)")
-        sbInsert.AppendLine("VALUES (")
-        sbInsert.AppendLine("   @ocorrenciaID,")
-        sbInsert.AppendLine("   @vitimaId,")
+        sbInsert.AppendLine("SELECT")
+        sbInsert.AppendLine("   OcorrenciaID,")
+        sbInsert.AppendLine("   VitimaID,")
         sbInsert.AppendLine("   @agora,")
         sbInsert.AppendLine("   @operadorId, ")
         sbInsert.AppendLine("   94,")
         sbInsert.AppendLine("   @operadorId,")
         sbInsert.AppendLine("   '',")
         sbInsert.AppendLine("   '',")
-        sbInsert.AppendLine("   @agora)")
+        sbInsert.AppendLine("   @agora FROM PosicaoOcorrencias WHERE OcorrenciaID = @ocorrenciaID AND DestinoDTHR IS NULL AND LeituraDTHR IS NOT NULL")
 
         Dim cn As SqlConnection = Conexao.AbreConexao()
         Dim comUpdate As New SqlCommand(sbUpdate.ToString, cn)
@@ -183,8 +183,8 @@ Public Class manut
         comInsert.Parameters.Add("@operadorId", SqlDbType.Int).Value = operadorId
 
         Try
-            comUpdate.ExecuteNonQuery()
             comInsert.ExecuteNonQuery()
+            comUpdate.ExecuteNonQuery()
 
             Return True
         Catch ex As Exception
@@ -203,7 +203,7 @@ Public Class manut
         sbUpdate.AppendLine("SET ")
         sbUpdate.AppendLine("    StatusEnvio = '0'")
         sbUpdate.AppendLine("WHERE")
-        sbUpdate.AppendLine("    OcorrenciaID = @ocorrenciaId")
+        sbUpdate.AppendLine("    OcorrenciaID = @ocorrenciaId AND StatusEnvio = '4'")
 
         Dim cn As SqlConnection = Conexao.AbreConexao()
         Dim comUpdate As New SqlCommand(sbUpdate.ToString, cn)
