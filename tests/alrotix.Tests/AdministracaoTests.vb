@@ -9,14 +9,6 @@ Public Class AdministracaoTests
     Private ReadOnly nav As New Navegador()
     Private ReadOnly apelido As String = Operadores.Cria("ADM", 1)
 
-    Private Shared Function Campos(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pares.Length - 2 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     <Fact>
     Public Sub Admin_entra_no_inicio_e_sai_para_o_login()
         Operadores.Entra(nav, apelido)
@@ -59,7 +51,7 @@ Public Class AdministracaoTests
 
         nav.Muda("OperadorTp", "MNTDOR")
         Assert.Contains(">" & alvo & "<", nav.Html)
-        nav.Clica("bt_reset", Campos("operador", alvoID.ToString))
+        nav.Clica("bt_reset", Navegador.Campos("operador", alvoID.ToString))
         Assert.Contains("A senha do Operador " & alvo & " foi redefinida com Sucesso!", nav.Texto)
 
         Dim outro As New Navegador()
@@ -84,7 +76,7 @@ Public Class AdministracaoTests
 
         Operadores.Entra(nav, apelido)
         nav.Abre("pesquisa-ocorrencia.aspx")
-        Dim periodo = Function(ini As Date, fim As Date) Campos("txt_Ini_Dia", ini.Day.ToString, "txt_Ini_Mes", ini.Month.ToString, "txt_Ini_Ano", ini.Year.ToString,
+        Dim periodo = Function(ini As Date, fim As Date) Navegador.Campos("txt_Ini_Dia", ini.Day.ToString, "txt_Ini_Mes", ini.Month.ToString, "txt_Ini_Ano", ini.Year.ToString,
                                                               "txt_Fim_Dia", fim.Day.ToString, "txt_Fim_Mes", fim.Month.ToString, "txt_Fim_Ano", fim.Year.ToString,
                                                               "txt_telefoneNM", "", "ddl_ListaOperador", "0", "txt_NM_Oco", "")
 
@@ -119,7 +111,7 @@ Public Class AdministracaoTests
         Dim amanha = Date.Today.AddDays(1)
         For Each ini In {New Date(2019, 10, 10), Date.Today}
             Dim fim = If(ini = Date.Today, amanha, New Date(2019, 9, 1))
-            nav.Clica("lnk_pesquisa", Campos("txt_Ini_Dia", ini.Day.ToString, "txt_Ini_Mes", ini.Month.ToString, "txt_Ini_Ano", ini.Year.ToString,
+            nav.Clica("lnk_pesquisa", Navegador.Campos("txt_Ini_Dia", ini.Day.ToString, "txt_Ini_Mes", ini.Month.ToString, "txt_Ini_Ano", ini.Year.ToString,
                                              "txt_Fim_Dia", fim.Day.ToString, "txt_Fim_Mes", fim.Month.ToString, "txt_Fim_Ano", fim.Year.ToString))
             Assert.Contains("alert('Data Inconsistente !!!')", nav.Html)
         Next

@@ -9,17 +9,9 @@ Imports Xunit
 ''' </summary>
 Public Class ConfiguracaoTests
 
-    Private Shared Function Campos(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pares.Length - 2 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     Private Shared Sub EntraAdm(nav As Navegador, apelido As String, Optional senha As String = Operadores.Senha)
         nav.Abre("ConfigCRU/autenticaADM.aspx")
-        nav.Clica("btEntrar", Campos("txUser", apelido, "txSenha", senha))
+        nav.Clica("btEntrar", Navegador.Campos("txUser", apelido, "txSenha", senha))
     End Sub
 
     ''' <summary>What the update routines could touch, but must leave alone on an up-to-date database.</summary>
@@ -63,7 +55,7 @@ Public Class ConfiguracaoTests
             Banco.Executa("UPDATE ParametrosGerais SET VersaoSistema = '1.4.4'")
             nav.Abre("login.aspx")
             Assert.Contains("/ConfigCRU/autenticaADM.aspx", nav.Url)
-            nav.Clica("btEntrar", Campos("txUser", apelido, "txSenha", Operadores.Senha))
+            nav.Clica("btEntrar", Navegador.Campos("txUser", apelido, "txSenha", Operadores.Senha))
             Assert.EndsWith("/ConfigCRU/Config.aspx?conf=bd", nav.Url)
             Assert.Contains("Configuração de Conexão com o Banco de Dados", nav.Texto)
             Assert.Contains("alrotix em 127.0.0.1,1433", nav.Texto)
@@ -112,13 +104,13 @@ Public Class ConfiguracaoTests
         nav.Muda("ddlUf", "SP")
         Assert.Contains(">CAMPINAS</option>", nav.Html)
         Try
-            nav.Clica("btSalvar", Campos("ddlMunicipio", "", "txDDD", "19"))
+            nav.Clica("btSalvar", Navegador.Campos("ddlMunicipio", "", "txDDD", "19"))
             Assert.Contains("Selecione o município.", nav.Texto)
-            nav.Clica("btSalvar", Campos("ddlMunicipio", "3509502", "txDDD", "1"))
+            nav.Clica("btSalvar", Navegador.Campos("ddlMunicipio", "3509502", "txDDD", "1"))
             Assert.Contains("Informe o DDD (2 ou 3 dígitos).", nav.Texto)
             Assert.Equal(original, File.ReadAllBytes(arquivo))
 
-            nav.Clica("btSalvar", Campos("ddlMunicipio", "3509502", "txDDD", "19"))
+            nav.Clica("btSalvar", Navegador.Campos("ddlMunicipio", "3509502", "txDDD", "19"))
             Assert.Contains("Configuração salva: CAMPINAS - SP, DDD 19.", nav.Texto)
             Assert.Equal("3509502", Banco.Valor("SELECT Valor FROM ParametrosSistema WHERE Chave = 'MUNICIPIO-PADRAO'").ToString())
             Dim salvo = XDocument.Load(arquivo)
@@ -135,7 +127,7 @@ Public Class ConfiguracaoTests
             Dim volta As New Navegador()
             EntraAdm(volta, Operadores.Cria("ADM", 1))
             volta.Muda("ddlUf", "SP")
-            volta.Clica("btSalvar", Campos("ddlMunicipio", municipioAntes, "txDDD", Chave(XDocument.Parse(Text.Encoding.UTF8.GetString(original).TrimStart(ChrW(&HFEFF))), "DDD")))
+            volta.Clica("btSalvar", Navegador.Campos("ddlMunicipio", municipioAntes, "txDDD", Chave(XDocument.Parse(Text.Encoding.UTF8.GetString(original).TrimStart(ChrW(&HFEFF))), "DDD")))
             File.WriteAllBytes(arquivo, original)
             Banco.Executa("UPDATE ParametrosSistema SET Valor = @v WHERE Chave = 'MUNICIPIO-PADRAO'", "@v", municipioAntes)
             Responde(Function(n) n.Texto.Contains(nomeAntes))

@@ -5,14 +5,6 @@ Imports Xunit
 ''' </summary>
 Public Class EntradaTests
 
-    Private Shared Function Campos(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pares.Length - 2 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     <Fact>
     Public Sub Login_leva_cada_perfil_ao_seu_modulo()
         Dim adm As New Navegador()

@@ -10,14 +10,6 @@ Public Class MonitoramentoTests
     Private ReadOnly apelido As String = Operadores.Cria("MNTDOR", 0)
     Private ReadOnly operadorID As Integer = Operadores.UltimoID
 
-    Private Shared Function Campos(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pares.Length - 2 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     <Fact>
     Public Sub Monitor_lista_as_fechadas_da_origem_e_do_periodo_e_pagina()
         Dim dia = Ocorrencias.DiaLivre()
@@ -34,7 +26,7 @@ Public Class MonitoramentoTests
 
         Operadores.Entra(nav, apelido)
         Dim data = dia.ToString("dd/MM/yyyy")
-        nav.Clica("btPesquisa", Campos("orig_list", origem.ToString, "txt_dtInicio", data, "txt_dtFinal", data))
+        nav.Clica("btPesquisa", Navegador.Campos("orig_list", origem.ToString, "txt_dtInicio", data, "txt_dtFinal", data))
         Dim pagina1 = nav.Html
         nav.Clica("Listar_GridView", argumento:="Page$2")
         Dim pagina2 = nav.Html
@@ -66,11 +58,11 @@ Public Class MonitoramentoTests
     Public Sub Troca_de_senha_confere_a_atual_e_o_tamanho()
         Operadores.Entra(nav, apelido)
         nav.Abre("Monitoramento/Alterar_Senha.aspx")
-        nav.Clica("bt_salvar", Campos("tx_senha", "errada", "tx_novaSenha1", "nova123", "tx_novaSenha2", "nova123"))
+        nav.Clica("bt_salvar", Navegador.Campos("tx_senha", "errada", "tx_novaSenha1", "nova123", "tx_novaSenha2", "nova123"))
         Assert.Contains("Senha Incorreta", nav.Html)
-        nav.Clica("bt_salvar", Campos("tx_senha", Operadores.Senha, "tx_novaSenha1", "abc", "tx_novaSenha2", "abc"))
+        nav.Clica("bt_salvar", Navegador.Campos("tx_senha", Operadores.Senha, "tx_novaSenha1", "abc", "tx_novaSenha2", "abc"))
         Assert.Contains("no mínimo 5 caracteres", nav.Html)
-        nav.Clica("bt_salvar", Campos("tx_senha", Operadores.Senha, "tx_novaSenha1", "nova123", "tx_novaSenha2", "nova123"))
+        nav.Clica("bt_salvar", Navegador.Campos("tx_senha", Operadores.Senha, "tx_novaSenha1", "nova123", "tx_novaSenha2", "nova123"))
         Assert.Contains("Senha alterada com Sucesso", nav.Html)
 
         Dim outro As New Navegador()
@@ -87,7 +79,7 @@ Public Class MonitoramentoTests
 
         Operadores.Entra(nav, apelido)
         Dim data = dia.ToString("dd/MM/yyyy")
-        nav.Clica("btnPesquisaRel", Campos("txt_dtInicio_rel", data, "txt_dtFinal_rel", data))
+        nav.Clica("btnPesquisaRel", Navegador.Campos("txt_dtInicio_rel", data, "txt_dtFinal_rel", data))
         Assert.EndsWith("/Monitoramento/relatorio.aspx", nav.Url)
         For Each texto In {"UNIDADE DE SUPORTE AVANÇADO", "30 A 59 ANOS", "FEMININO", "TOTAL", data}
             Assert.Contains(texto, nav.Texto)
@@ -110,7 +102,7 @@ Public Class MonitoramentoTests
 
         Operadores.Entra(nav, apelido)
         nav.Abre("pesquisa-ocorrencia-operacao.aspx?operadorID1=" & operadorID)
-        nav.Clica("lnk_pesquisa", Campos("txt_Ini_Dia", dia.Day.ToString, "txt_Ini_Mes", dia.Month.ToString, "txt_Ini_Ano", dia.Year.ToString,
+        nav.Clica("lnk_pesquisa", Navegador.Campos("txt_Ini_Dia", dia.Day.ToString, "txt_Ini_Mes", dia.Month.ToString, "txt_Ini_Ano", dia.Year.ToString,
                                          "txt_Fim_Dia", dia.Day.ToString, "txt_Fim_Mes", dia.Month.ToString, "txt_Fim_Ano", dia.Year.ToString,
                                          "txt_telefoneDDD", "11", "txt_telefoneNM", telefone))
         Assert.Contains("ficha-ocorrencia.aspx?ocorrenciaID=" & id, nav.Html)

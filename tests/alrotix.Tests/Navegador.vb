@@ -22,6 +22,15 @@ Public Class Navegador
     End Property
     Public Property Cabecalhos As WebHeaderCollection
 
+    ''' <summary>Form fields by control id, given as id, value pairs.</summary>
+    Public Shared Function Campos(ParamArray pares() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pares.Length - 2 Step 2
+            d(pares(i)) = pares(i + 1)
+        Next
+        Return d
+    End Function
+
     Public Function Abre(caminho As String) As String
         Return Envia(If(caminho.StartsWith("http"), caminho, Raiz & caminho), Nothing)
     End Function

@@ -21,14 +21,6 @@ Public Class RelatoriosTests
         Operadores.Entra(nav, Operadores.Cria("ADM", 1))
     End Sub
 
-    Private Shared Function Campos(ParamArray pares() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pares.Length - 2 Step 2
-            d(pares(i)) = pares(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>
     ''' The test's own municipality (code 99000nn, in no real state so the state lists don't show it),
     ''' emptied of the rows a previous run of the test left.
@@ -99,7 +91,7 @@ Public Class RelatoriosTests
     Private Sub Filtra(de As Date, ate As Date, municipio As Integer)
         nav.Muda("tx_dtInicial", de.ToString("dd/MM/yyyy"))
         nav.Muda("tx_dtFinal", ate.ToString("dd/MM/yyyy"))
-        nav.Clica("bt_insere_municipio", Campos("box_municipio", municipio.ToString))
+        nav.Clica("bt_insere_municipio", Navegador.Campos("box_municipio", municipio.ToString))
         Assert.Matches("<option value=""" & municipio & """>TESTE RELATORIO", nav.Html)
     End Sub
 
@@ -165,7 +157,7 @@ Public Class RelatoriosTests
         Assert.Equal("TOTAL", Grade(nav.Html).Last.First)
 
         Filtra(dia, dia, mun)
-        nav.Clica("bt_pesquisar", Campos("DropDownListTipo", "1"))
+        nav.Clica("bt_pesquisar", Navegador.Campos("DropDownListTipo", "1"))
         Assert.Equal(2, Total(nav.Html, "Solicitação de Envio de Unidade Móvel"))
         Assert.Equal(1, Total(nav.Html, "Atendimento - TROTE"))
         Assert.Equal(1, Total(nav.Html, "Outros"))
@@ -217,7 +209,7 @@ Public Class RelatoriosTests
 
         ' Fifteen days from the 1st of the month for the municipality: day 10 holds both.
         nav.Muda("tx_dtInicial", New Date(ano, mes, 1).ToString("dd/MM/yyyy"))
-        nav.Clica("bt_pesquisar", Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
+        nav.Clica("bt_pesquisar", Navegador.Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
         Dim valores = Grade(nav.Html)(2)
         Assert.Equal(30, valores.Length)
         Assert.Equal({"2", "3m00s"}, valores.Skip(18).Take(2).ToArray())
@@ -243,7 +235,7 @@ Public Class RelatoriosTests
         Assert.Matches("<option selected=""selected"" value=""0"">TODOS</option>", nav.Html)
         Assert.Contains("<option value=""" & mun & """>", nav.Html)
 
-        nav.Clica("bt_pesquisar", Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
+        nav.Clica("bt_pesquisar", Navegador.Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
         Assert.Equal({"2", "1m00s"}, LinhaDe(nav.Html, "TR TARM").Skip(19).Take(2).ToArray())
         Assert.Equal({"2", "3m00s"}, LinhaDe(nav.Html, "TR Chegada Local").Skip(19).Take(2).ToArray())
         Assert.Equal({"", ""}, LinhaDe(nav.Html, "TR Chegada Destino").Skip(19).Take(2).ToArray())
@@ -265,7 +257,7 @@ Public Class RelatoriosTests
         ' The end of the number, the days and the municipality find that one occurrence.
         nav.Muda("tx_dtInicial", t0.ToString("dd/MM/yyyy"))
         nav.Muda("tx_dtFinal", t0.ToString("dd/MM/yyyy"))
-        nav.Clica("bt_pesquisar", Campos("tx_ocorencia", id.ToString.Substring(6), "dd_municipio", mun.ToString))
+        nav.Clica("bt_pesquisar", Navegador.Campos("tx_ocorencia", id.ToString.Substring(6), "dd_municipio", mun.ToString))
         Dim linhas = Grade(nav.Html)
         Assert.Equal(2, linhas.Count)
         Assert.Equal({id.ToString, t0.ToString("dd/MM/yyyy HH:mm:ss"), t0.AddMinutes(1).ToString("dd/MM/yyyy HH:mm:ss")}, linhas(1).Take(3).ToArray())
@@ -292,7 +284,7 @@ Public Class RelatoriosTests
 
         ' The date box posts back on its own (and reloads the profiles), then the profile is picked.
         nav.Muda("tx_dtInicial", ontem.ToString("dd/MM/yyyy"))
-        nav.Clica("bt_pesquisar", Campos("dd_perfil", "MEDICO"))
+        nav.Clica("bt_pesquisar", Navegador.Campos("dd_perfil", "MEDICO"))
         Dim linhas = Grade(nav.Html)
         Assert.Equal(3, linhas.Count)
         Assert.Equal({"MEDICO", medico}, linhas(1).Skip(3).ToArray())
@@ -322,8 +314,8 @@ Public Class RelatoriosTests
         Assert.Equal("TOTAL", Grade(nav.Html).Last.First)
 
         ' Female victims of the municipality over the year the date boxes hold.
-        nav.Clica("bt_insere_municipio", Campos("box_municipio", mun.ToString))
-        nav.Clica("bt_pesquisar", Campos("dd_genero", "F"))
+        nav.Clica("bt_insere_municipio", Navegador.Campos("box_municipio", mun.ToString))
+        nav.Clica("bt_pesquisar", Navegador.Campos("dd_genero", "F"))
         linha = LinhaDe(nav.Html, "TESTE RELATORIO 10")
         Assert.Equal("2", linha(mes))
         Assert.Equal("2", linha.Last)

@@ -21,7 +21,7 @@ Public Class ConfigBD
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The redirect stays outside any Try, so its ThreadAbortException is not swallowed.
-        If Not AdministradorAutenticado() Then
+        If Not AdministradorAutenticado(Me) Then
             Response.Redirect("autenticaADM.aspx")
         End If
 
@@ -32,19 +32,19 @@ Public Class ConfigBD
 
     ''' <summary>
     ''' The same test autenticaADM makes to skip its form: the session's GUID must still equal the
-    ''' application value stored under the operator's nickname.
+    ''' application value stored under the operator's nickname. config_municipio uses it too.
     ''' </summary>
-    Private Function AdministradorAutenticado() As Boolean
+    Friend Shared Function AdministradorAutenticado(ByVal pagina As System.Web.UI.Page) As Boolean
         Try
-            If Session("OperadorID2") Is Nothing OrElse Session("configADM") Is Nothing Then
+            If pagina.Session("OperadorID2") Is Nothing OrElse pagina.Session("configADM") Is Nothing Then
                 Return False
             End If
-            Dim dr As DataTable = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID2").ToString())
+            Dim dr As DataTable = usuario_seleciona.UsuarioSelecionaID(pagina.Session("OperadorID2").ToString())
             If dr.Rows.Count = 0 Then
                 Return False
             End If
             Dim apelido As String = dr.Rows(0).Item("OperadorApelido").ToString()
-            Return Application(apelido) IsNot Nothing AndAlso Session("configADM").ToString() = Application(apelido).ToString()
+            Return pagina.Application(apelido) IsNot Nothing AndAlso pagina.Session("configADM").ToString() = pagina.Application(apelido).ToString()
         Catch ex As Exception
             Return False
         End Try

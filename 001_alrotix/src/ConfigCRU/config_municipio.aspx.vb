@@ -18,7 +18,7 @@ Public Class config_municipio
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The redirect stays outside any Try, so its ThreadAbortException is not swallowed.
-        If Not AdministradorAutenticado() Then
+        If Not ConfigBD.AdministradorAutenticado(Me) Then
             Response.Redirect("autenticaADM.aspx")
         End If
 
@@ -39,26 +39,6 @@ Public Class config_municipio
             ddlMunicipio.Items.Insert(0, New ListItem("Selecione o estado", ""))
         End If
     End Sub
-
-    ''' <summary>
-    ''' The same test autenticaADM makes to skip its form: the session's GUID must still equal the
-    ''' application value stored under the operator's nickname.
-    ''' </summary>
-    Private Function AdministradorAutenticado() As Boolean
-        Try
-            If Session("OperadorID2") Is Nothing OrElse Session("configADM") Is Nothing Then
-                Return False
-            End If
-            Dim dr As DataTable = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID2").ToString())
-            If dr.Rows.Count = 0 Then
-                Return False
-            End If
-            Dim apelido As String = dr.Rows(0).Item("OperadorApelido").ToString()
-            Return Application(apelido) IsNot Nothing AndAlso Session("configADM").ToString() = Application(apelido).ToString()
-        Catch ex As Exception
-            Return False
-        End Try
-    End Function
 
     Private Sub MostraAtual()
         lbAtual.Text = HttpUtility.HtmlEncode(ConfigurationManager.AppSettings("MunicipioNM")) &
