@@ -10,7 +10,7 @@ bash scripts/db.sh start
 bash scripts/web.sh start
 runner="$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 set +e
-mono "$runner" tests/alrotix.Tests/bin/Debug/net48/alrotix.Tests.dll -parallel none | tee .test.log
+timeout 1800 mono "$runner" tests/alrotix.Tests/bin/Debug/net48/alrotix.Tests.dll -parallel none | tee .test.log
 set -e
 summary=$(grep -E 'Total: [0-9]+' .test.log | tail -1)
 total=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$summary")
