@@ -14,27 +14,6 @@
         </ul>
     </div>
     <div class="caixa">
-        <h2>Ferramentas por ocorrência</h2>
-        <div class="campo">
-            <label for="adm_oco">Nº da ocorrência</label>
-            <input type="text" id="adm_oco" maxlength="12" />
-        </div>
-        <ul>
-            <li><a href="../ficha_ocorrenciaM.aspx?OcoCodId=" onclick="return admAbrir(this, 'OcoCodId');">Ficha resumida</a></li>
-            <li><a href="../RelatGeral_Ocorrencia.aspx?OcorrenciaID=" onclick="return admAbrir(this, 'OcorrenciaID');">Relatório geral</a></li>
-            <li><a href="../CancelaVeiculo.aspx?ocoId=" onclick="return admAbrir(this, 'ocoId');">Liberar veículo</a></li>
-            <li><a href="../CorrigeFila.aspx?ocoId=" onclick="return admAbrir(this, 'ocoId');">Corrigir fila</a></li>
-        </ul>
-        <script type="text/javascript">
-            function admAbrir(link, chave) {
-                var n = document.getElementById('adm_oco').value.replace(/\D/g, '');
-                if (n === '') { alert('Informe o número da ocorrência.'); return false; }
-                window.location.href = link.href.split('?')[0] + '?' + chave + '=' + n;
-                return false;
-            }
-        </script>
-    </div>
-    <div class="caixa">
         <h2>Relatórios</h2>
         <ul>
             <li><a href="../R1ChamadasRecebidas.aspx">R1 Chamadas recebidas</a></li>
