@@ -178,7 +178,6 @@ Public Class manut
 
         comInsert.CommandType = CommandType.Text
         comInsert.Parameters.Add("@ocorrenciaId", SqlDbType.BigInt).Value = ocorrenciaId
-        comInsert.Parameters.Add("@vitimaId", SqlDbType.Int).Value = vitimaId
         comInsert.Parameters.Add("@agora", SqlDbType.DateTime).Value = DateTime.Now
         comInsert.Parameters.Add("@operadorId", SqlDbType.Int).Value = operadorId
 
