@@ -50,9 +50,9 @@ Public Class CancelaVeiculo
                     dr = cl_pesquisa.SelecionaVeiculosOcorrencia(ocorrenciaId)
                     ' An empty result makes Rows(0) throw, which shows the no-vehicles warning
                     ' instead.
-                    lb_apelido.Text = dr.Rows(0).Item("OcorrenciaApelido")
+                    lb_apelido.Text = dr.Rows(0).Item("OcorrenciaApelido").ToString
                     lb_data.Text = dr.Rows(0).Item("DTHR")
-                    lb_telefone.Text = dr.Rows(0).Item("Telefone")
+                    lb_telefone.Text = dr.Rows(0).Item("Telefone").ToString
                     GridVeiculos.DataSource = dr
                     GridVeiculos.DataBind()
                 Catch ex As Exception

@@ -191,6 +191,10 @@ Public Class Login1
         End If
     End Sub
 
+    Protected Sub LinkButton8_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LinkButton8.Click
+        Response.Redirect(Request.Url.AbsolutePath)
+    End Sub
+
     Protected Sub lnkEntrar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkEntrar.Click
 
         Dim scriptString As String = "000"

@@ -288,7 +288,7 @@ Public Class ficha_ocorrencia
           & Server.HtmlEncode(dr.Rows(a).Item("AVALICAO").ToString) _
           & "</td></tr></table></td></tr></table>"
         Next
-        strCab = strCab & "</div></div></div>'"
+        strCab = strCab & "</div></div></div>"
         dr.Clear()
         icount = 0
         vitimaID = 0
@@ -408,7 +408,7 @@ Public Class ficha_ocorrencia
           ' movements.
           strCab = strCab & "<table width='100%' border='0' class='tb-vitimas-regulamentacao' cellspacing='0' cellpadding='0'>" _
           & "<tr>" _
-          & "<td align='center' class='numero-vimitas'><p class='numero-vitima'>01</p>Vítima</td>" _
+          & "<td align='center' class='numero-vimitas'><p class='numero-vitima'>" & icount & "</p>Vítima</td>" _
           & "<td style='padding:0;'><table width='100%' class='dados-vitimas' border='0' cellspacing='0' cellpadding='0'>" _
           & "<tr><td>Profissional: " _
           & Server.HtmlEncode(dr.Rows(a).Item("OPERADOR_DECISAO").ToString) _

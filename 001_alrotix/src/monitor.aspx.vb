@@ -115,6 +115,7 @@ Partial Public Class monitor
         If txt_dtInicio.Text = "" OrElse txt_dtFinal.Text = "" Then
             lbl_alerta.Text = lbl_alerta.Text + " selecione o período inicial e final! "
         Else
+            Listar_GridView.PageIndex = 0
             Pesquisar()
         End If
     End Sub

@@ -60,7 +60,7 @@ Public Class int_drarovan_gravador
                 dtInfoOco.Clear()
                 strOco_dia = Right("00" & Microsoft.VisualBasic.Day(dtBusca_OCO), 2)
                 strOco_mes = Right("00" & Microsoft.VisualBasic.Month(dtBusca_OCO), 2)
-                strOco_ano = Right("0000" & Microsoft.VisualBasic.Year(Now), 4)
+                strOco_ano = Right("0000" & Microsoft.VisualBasic.Year(dtBusca_OCO), 4)
                 strOco_hora = Right("00" & Microsoft.VisualBasic.Hour(dtBusca_OCO), 2)
                 strOco_min = Right("00" & Microsoft.VisualBasic.Minute(dtBusca_OCO), 2)
                 strOco_sec = Right("00" & Microsoft.VisualBasic.Second(dtBusca_OCO), 2)

@@ -99,9 +99,11 @@ Public Class AdministracaoTests
         Assert.Contains("ocorrenciaID=" & porOperador, nav.Html)
         Assert.DoesNotContain("ocorrenciaID=" & porTelefone, nav.Html)
 
-        ' The record the lightbox opens shows it to the admin.
+        ' The record the lightbox opens shows it to the admin, each victim's decision under its number.
+        Banco.Executa("INSERT INTO HISTORICO_DECISAO_GESTORA (OCORRENCIAID, VITIMAID, STATUS) VALUES (@o, 1, 'F'), (@o, 2, 'F')", "@o", porOperador)
         nav.Abre("ficha-ocorrencia.aspx?ocorrenciaID=" & porOperador)
         Assert.Contains("SOLICITANTE TESTE", nav.Texto)
+        Assert.Matches("numero-vitima'>1</p>Vítima(.|\n)*numero-vitima'>2</p>Vítima", nav.Texto)
     End Sub
 
     <Fact>

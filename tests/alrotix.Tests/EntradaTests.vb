@@ -41,9 +41,13 @@ Public Class EntradaTests
         Assert.Contains("1.4.5", nav.Html)
         Assert.Contains("SÃO PAULO", nav.Html)
         Assert.Matches("id=""lbl_Estat_Ligacoes""[^>]*>0*" & (antes + 1) & "<", nav.Html)
+        ' A call made after the page was shown: Atualizar shows it.
+        Ocorrencias.Cria(Date.Now)
+        nav.Clica("LinkButton8")
+        Assert.Matches("id=""lbl_Estat_Ligacoes""[^>]*>0*" & (antes + 2) & "<", nav.Html)
 
         nav.Abre("painel_Tempo.aspx")
-        Assert.Matches("id=""lbl_Estat_Ligacoes""[^>]*>0*" & (antes + 1) & "<", nav.Html)
+        Assert.Matches("id=""lbl_Estat_Ligacoes""[^>]*>0*" & (antes + 2) & "<", nav.Html)
         Assert.Matches("id=""lbl_Estat_Trotes""[^>]*>0*[1-9][0-9]*<", nav.Html)
     End Sub
 

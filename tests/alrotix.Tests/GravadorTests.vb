@@ -23,6 +23,9 @@ Public Class GravadorTests
                      gravador.int_drarovan_gravador.drarovan_gravador(id.ToString, operador, "I", "127.0.0.1", "0"))
         Assert.Equal("drarovan-garvezo - " & cnes & "[F][OCORRENCIAID=" & id & "_20240101001003_" & cnes & "_0][tipo=TROTE][local=SÃO PAULO][operadornm=TESTE T" & operador & "]",
                      gravador.int_drarovan_gravador.drarovan_gravador(id.ToString, operador, "F", "127.0.0.1", "0"))
+        ' inicioOco given: the whole stamp, year included, comes from the occurrence's position row.
+        Assert.Matches("\[ocorrenciaid=" & id & "_2024010100(1003|1245)_" & cnes & "_1\]$",
+                       gravador.int_drarovan_gravador.drarovan_gravador(id.ToString, operador, "I", "127.0.0.1", "1"))
         Assert.Equal("drarovan-garvezo - " & cnes, gravador.int_drarovan_gravador.drarovan_gravador("", operador, "L", "127.0.0.1", "0"))
         Assert.Equal("[00]", gravador.int_drarovan_gravador.drarovan_gravador(id.ToString, operador, "i", "127.0.0.1", "0"))
     End Sub

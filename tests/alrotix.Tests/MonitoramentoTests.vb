@@ -41,6 +41,9 @@ Public Class MonitoramentoTests
             Assert.DoesNotContain(aberta.ToString, html)
             Assert.DoesNotContain(outra.ToString, html)
         Next
+        ' A new search from page 2 starts on page 1.
+        nav.Clica("btPesquisa", Navegador.Campos("orig_list", origem.ToString, "txt_dtInicio", data, "txt_dtFinal", data))
+        Assert.Contains(ids(11).ToString, nav.Html)
     End Sub
 
     <Fact>

@@ -46,6 +46,7 @@ Public Class OcorrenciaTests
         Dim id = Aberta()
         Dim liberado = Ocorrencias.CriaEnvio(id, "USA", 1)
         Dim outro = Ocorrencias.CriaEnvio(id, "USB", 2)
+        Banco.Executa("UPDATE Ocorrencia SET OcorrenciaApelido = NULL WHERE OcorrenciaID = @id", "@id", id)
 
         Operadores.Entra(nav, apelido)
         nav.Abre("CancelaVeiculo.aspx?ocoId=" & id)
