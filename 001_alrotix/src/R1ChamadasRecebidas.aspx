@@ -46,6 +46,6 @@
         EmptyDataText="Nenhum registro encontrado."
         OnPageIndexChanging="GridRel_PageIndexChanging" OnRowDataBound="GridRel_RowDataBound">
     </asp:GridView>
-    <asp:GridView ID="GridExcel" runat="server" AutoGenerateColumns="true" Visible="false">
+    <asp:GridView ID="GridExcel" runat="server" AutoGenerateColumns="true" Visible="false" OnRowDataBound="GridRel_RowDataBound">
     </asp:GridView>
 </asp:Content>

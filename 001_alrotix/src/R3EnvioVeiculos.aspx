@@ -71,6 +71,6 @@
         EmptyDataText="Nenhum registro encontrado."
         OnPageIndexChanging="GridRel_PageIndexChanging" OnDataBound="GridRel_DataBound">
     </asp:GridView>
-    <asp:GridView ID="GridExcel" runat="server" AutoGenerateColumns="true" Visible="false">
+    <asp:GridView ID="GridExcel" runat="server" AutoGenerateColumns="true" Visible="false" OnDataBound="GridRel_DataBound">
     </asp:GridView>
 </asp:Content>

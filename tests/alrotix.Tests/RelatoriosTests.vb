@@ -40,14 +40,14 @@ Public Class RelatoriosTests
 
     ''' <summary>
     ''' Response-time events of an occurrence: TARM opening at t0 to the queue one minute later,
-    ''' and the team's trip ending at the scene (event 8) the given minutes after t0.
+    ''' and the team's trip ending at the scene (event 8) the given seconds after t0.
     ''' </summary>
-    Private Shared Sub CriaTempo(ocorrenciaID As Long, t0 As Date, minutosAteLocal As Integer)
+    Private Shared Sub CriaTempo(ocorrenciaID As Long, t0 As Date, segundosAteLocal As Integer)
         Dim cod = CInt(Banco.Valor("INSERT INTO TEMPO_RESPOSTA (DT_INICIO, DT_FIM, FINALIZADO, OCORRENCIA_ID, ATIVO) VALUES (@t0, @t8, 1, @id, 1) SELECT SCOPE_IDENTITY()",
-                                   "@t0", t0, "@t8", t0.AddMinutes(minutosAteLocal), "@id", ocorrenciaID))
+                                   "@t0", t0, "@t8", t0.AddSeconds(segundosAteLocal), "@id", ocorrenciaID))
         Banco.Executa("INSERT INTO TEMPO_RESP_ITENS (COD_EVENTO_INICIO, COD_EVENTO_FIM, DT_INICIO_EVENTO, DT_FINAL_EVENTO, COD_TEMPO_RESP, ATIVO) VALUES (1, 2, @t0, @t1, @cod, 2) " &
                       "INSERT INTO TEMPO_RESP_ITENS (COD_EVENTO_INICIO, COD_EVENTO_FIM, DT_INICIO_EVENTO, DT_FINAL_EVENTO, COD_TEMPO_RESP, ATIVO) VALUES (7, 8, @t1, @t8, @cod, 2)",
-                      "@t0", t0, "@t1", t0.AddMinutes(1), "@t8", t0.AddMinutes(minutosAteLocal), "@cod", cod)
+                      "@t0", t0, "@t1", t0.AddMinutes(1), "@t8", t0.AddSeconds(segundosAteLocal), "@cod", cod)
     End Sub
 
     ''' <summary>The rows of the report grid (header first), each as its cells' text.</summary>
@@ -139,7 +139,8 @@ Public Class RelatoriosTests
         Assert.Equal({"TESTE RELATORIO 1", "2", "1", "0", "3"}, LinhaDe(nav.Html, "TESTE RELATORIO 1"))
         TotalEmNegrito(nav.Html, 3)
 
-        Exporta("TESTE RELATORIO 1")
+        Exporta("TESTE RELATORIO 1", ">TOTAL<")
+        Assert.DoesNotContain("zTOTAL", nav.Html)
     End Sub
 
     <Fact>
@@ -199,21 +200,23 @@ Public Class RelatoriosTests
         Dim mun = Municipio(6)
         Dim coluna = 2 * (mes - If(mes < 7, 1, 7)) ' Qtd column of the month in the default half-year
         Dim antes = Grade(nav.Abre("R6TempoResposta.aspx"))(2)(coluna)
-        CriaTempo(Ocorrencias.Cria(dia.AddHours(8), municipioID:=mun), dia.AddHours(8), 2)
-        CriaTempo(Ocorrencias.Cria(dia.AddHours(9), municipioID:=mun), dia.AddHours(9), 4)
+        ' 170 s and 190 s: a mean of 3m00s, where averaging minutes and seconds apart gives 2m30s.
+        CriaTempo(Ocorrencias.Cria(dia.AddHours(8), municipioID:=mun), dia.AddHours(8), 170)
+        CriaTempo(Ocorrencias.Cria(dia.AddHours(9), municipioID:=mun), dia.AddHours(9), 190)
 
         ' Default view: the half-year, one Qtd/Tempo pair a month, all municipalities.
         nav.Abre("R6TempoResposta.aspx")
         Assert.Contains(">" & meses(mes - 1) & "<", nav.Html)
         Assert.Equal(CInt("0" & antes) + 2, CInt(Grade(nav.Html)(2)(coluna)))
 
-        ' Fifteen days from the 1st of the month for the municipality: day 10 holds both.
-        nav.Muda("tx_dtInicial", New Date(ano, mes, 1).ToString("dd/MM/yyyy"))
+        ' Fifteen days from the last four of the month before, for the municipality: the days
+        ' go on into the month, and day 10 (the 14th column) holds both.
+        nav.Muda("tx_dtInicial", New Date(ano, mes, 1).AddDays(-4).ToString("dd/MM/yyyy"))
         nav.Clica("bt_pesquisar", Navegador.Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
         Dim valores = Grade(nav.Html)(2)
         Assert.Equal(30, valores.Length)
-        Assert.Equal({"2", "3m00s"}, valores.Skip(18).Take(2).ToArray())
-        Assert.Equal("", valores(16))
+        Assert.Equal({"2", "3m00s"}, valores.Skip(26).Take(2).ToArray())
+        Assert.Equal("", valores(24))
 
         Exporta("10_Qt", "10_T", "3m00s")
     End Sub
@@ -223,22 +226,24 @@ Public Class RelatoriosTests
         Dim mun = Municipio(7)
         Dim coluna = 1 + 2 * (mes - If(mes < 7, 1, 7))
         Dim antes = LinhaDe(nav.Abre("R7TempoRespostaDetalhado.aspx"), "TR Chegada Local")(coluna)
-        CriaTempo(Ocorrencias.Cria(dia.AddHours(8), municipioID:=mun), dia.AddHours(8), 2)
-        CriaTempo(Ocorrencias.Cria(dia.AddHours(9), municipioID:=mun), dia.AddHours(9), 4)
+        Dim segundo = New Date(ano, mes, 2)
+        CriaTempo(Ocorrencias.Cria(segundo.AddHours(8), municipioID:=mun), segundo.AddHours(8), 170)
+        CriaTempo(Ocorrencias.Cria(segundo.AddHours(9), municipioID:=mun), segundo.AddHours(9), 190)
 
         nav.Abre("R7TempoRespostaDetalhado.aspx")
         Assert.Equal(CInt("0" & antes) + 2, CInt(LinhaDe(nav.Html, "TR Chegada Local")(coluna)))
 
         ' A date change reloads the municipalities and keeps "TODOS" chosen.
-        nav.Muda("tx_dtInicial", New Date(ano, mes, 1).ToString("dd/MM/yyyy"))
+        nav.Muda("tx_dtInicial", New Date(ano, mes, 1).AddDays(-4).ToString("dd/MM/yyyy"))
         nav.Muda("tx_dtFinal", New Date(ano, mes, 15).ToString("dd/MM/yyyy"))
         Assert.Matches("<option selected=""selected"" value=""0"">TODOS</option>", nav.Html)
         Assert.Contains("<option value=""" & mun & """>", nav.Html)
 
+        ' Ten days from the last four of the month before: day 2 of the month is the 6th column.
         nav.Clica("bt_pesquisar", Navegador.Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
-        Assert.Equal({"2", "1m00s"}, LinhaDe(nav.Html, "TR TARM").Skip(19).Take(2).ToArray())
-        Assert.Equal({"2", "3m00s"}, LinhaDe(nav.Html, "TR Chegada Local").Skip(19).Take(2).ToArray())
-        Assert.Equal({"", ""}, LinhaDe(nav.Html, "TR Chegada Destino").Skip(19).Take(2).ToArray())
+        Assert.Equal({"2", "1m00s"}, LinhaDe(nav.Html, "TR TARM").Skip(11).Take(2).ToArray())
+        Assert.Equal({"2", "3m00s"}, LinhaDe(nav.Html, "TR Chegada Local").Skip(11).Take(2).ToArray())
+        Assert.Equal({"", ""}, LinhaDe(nav.Html, "TR Chegada Destino").Skip(11).Take(2).ToArray())
     End Sub
 
     <Fact>
@@ -246,9 +251,9 @@ Public Class RelatoriosTests
         Dim mun = Municipio(8)
         Dim t0 = Date.Today.AddDays(-3).AddHours(8)
         Dim id = Ocorrencias.Cria(t0, municipioID:=mun)
-        CriaTempo(id, t0, 6)
+        CriaTempo(id, t0, 360)
         Dim outra = Ocorrencias.Cria(t0.AddHours(1), municipioID:=mun)
-        CriaTempo(outra, t0.AddHours(1), 5)
+        CriaTempo(outra, t0.AddHours(1), 300)
 
         ' Default view: the last thirty days, newest occurrence first.
         nav.Abre("R8TempoRespostaOcorrencia.aspx")

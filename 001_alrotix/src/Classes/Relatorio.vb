@@ -641,6 +641,7 @@ Public Class Relatorio
                 rd = celReader(c, dataini, DtInicial, DtFinal, 1, 8, municipiosIN, isMes)
                 If c = Date.DaysInMonth(DtInicial.Year, dataini) Then
                     c = 1
+                    dataini = dataini Mod 12 + 1
                 Else
                     c += 1
                 End If
@@ -651,9 +652,6 @@ Public Class Relatorio
                     dr.Item(itemFim) = Dt.Rows(0)("Tempo")
                     itemInicio = itemFim + 1
                     itemFim = itemInicio + 1
-                End If
-                If dataini = 12 Then
-                    dataini = 1
                 End If
             Next
         End If
@@ -778,6 +776,8 @@ Public Class Relatorio
                 Next
             Else
                 c = diaini
+                ' Each stage walks the days again from the first month.
+                dataini = DtInicial.Month
                 If diaini < diafim Then
                     cInicio = diaini
                     cFinal = diafim
@@ -793,6 +793,7 @@ Public Class Relatorio
                     rd = celReader(c, dataini, DtInicial, DtFinal, colunaInicio, colunaFim, municipiosIN, isMes)
                     If c = Date.DaysInMonth(DtInicial.Year, dataini) Then
                         c = 1
+                        dataini = dataini Mod 12 + 1
                     Else
                         c += 1
                     End If
@@ -803,9 +804,6 @@ Public Class Relatorio
                         drIT.Item(itemFim) = Dt.Rows(0)("Tempo")
                         itemInicio = itemFim + 1
                         itemFim = itemInicio + 1
-                    End If
-                    If dataini = 12 Then
-                        dataini = 1
                     End If
                 Next
             End If
@@ -876,12 +874,12 @@ Public Class Relatorio
         Else
             sqlQ.AppendLine(" SUM(CASE WHEN (DATEPART(DAY, AVERAGE.TMIN) = " & contador & ")  THEN 1 ELSE 0 END) Qtd, ")
         End If
-        ' Minutes and seconds are averaged separately with integer AVG and then joined as text;
-        ' RIGHT('00' + ..., 2) pads the seconds to two digits. Example: spans of 125 s and 245 s
-        ' give minutes (2+4)/2 = 3 and seconds (5+5)/2 = 5, so '3m05s'. With no matching
-        ' occurrence, both Qtd and Tempo come back NULL.
-        sqlQ.AppendLine(" CONVERT (VARCHAR, AVG (CONVERT (INT, DATEDIFF(SECOND, AVERAGE.TMIN, AVERAGE.TMAX) / 60))) + 'm' ")
-        sqlQ.AppendLine(" + RIGHT('00' + CONVERT (VARCHAR, (AVG (CONVERT (INT, DATEDIFF(SECOND, AVERAGE.TMIN, AVERAGE.TMAX) % 60)))), 2) + 's' AS Tempo ")
+        ' The span in seconds is averaged once with integer AVG, then split into minutes and
+        ' seconds and joined as text; RIGHT('00' + ..., 2) pads the seconds to two digits.
+        ' Example: spans of 50 s and 70 s give 60 s, so '1m00s'. With no matching occurrence,
+        ' both Qtd and Tempo come back NULL.
+        sqlQ.AppendLine(" CONVERT (VARCHAR, AVG (DATEDIFF(SECOND, AVERAGE.TMIN, AVERAGE.TMAX)) / 60) + 'm' ")
+        sqlQ.AppendLine(" + RIGHT('00' + CONVERT (VARCHAR, AVG (DATEDIFF(SECOND, AVERAGE.TMIN, AVERAGE.TMAX)) % 60), 2) + 's' AS Tempo ")
         sqlQ.AppendLine(" FROM ( SELECT ")
         ' The inner query gives one row per occurrence, with its earliest item start and latest
         ' item end. Only TEMPO_RESPOSTA rows with ATIVO = 1 take part.
