@@ -119,8 +119,21 @@ Public Class ConfiguracaoTests
             Assert.Equal("CAMPINAS", Chave(salvo, "MunicipioNM"))
             Assert.Equal("19", Chave(salvo, "DDD"))
 
+            Assert.Equal({"SQLConnectionString", "SQLConnectionString_crsamu"}, salvo.Root.Element("connectionStrings").Elements("add").Select(Function(e) e.Attribute("name").Value))
+
             Dim login = Responde(Function(n) n.Texto.Contains("CAMPINAS"))
             Assert.Contains("CAMPINAS", login.Texto)
+
+            ' The site starts again on the saved file: the new region, and sign-in works.
+            Dim reinicio = Process.Start(New ProcessStartInfo("bash", "scripts/web.sh restart") With {.WorkingDirectory = Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(arquivo))), .UseShellExecute = False})
+            reinicio.WaitForExit()
+            Assert.Equal(0, reinicio.ExitCode)
+            Assert.Contains("CAMPINAS", Responde(Function(n) n.Texto.Contains("CAMPINAS")).Texto)
+            Dim adm As New Navegador()
+            EntraAdm(adm, "admin", "admin")
+            Assert.Contains("CAMPINAS (código 3509502, estado 35, DDD 19)", adm.Texto)
+            Operadores.Entra(adm, "admin", "admin")
+            Assert.EndsWith("/Administrativo/Default.aspx", adm.Url)
         Finally
             ' Saved back through the page as well: Mono's host keeps the settings it saved in memory
             ' and does not reload Web.config when the file is written from outside.

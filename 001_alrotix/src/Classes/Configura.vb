@@ -71,7 +71,12 @@ Public Class Configura
         End Try
 
         Dim path As String = System.Web.HttpContext.Current.Request.ApplicationPath
-        Dim webConfig As System.Configuration.Configuration = WebConfigurationManager.OpenWebConfiguration(path)
+        ' A configuration mapped to the site's folder reads web.config alone. Mono's
+        ' OpenWebConfiguration hands back the one its runtime shares, whose save rewrites every
+        ' section the runtime has read and drops the connection strings.
+        Dim mapa As New WebConfigurationFileMap()
+        mapa.VirtualDirectories.Add(path, New VirtualDirectoryMapping(HttpRuntime.AppDomainAppPath, True))
+        Dim webConfig As System.Configuration.Configuration = WebConfigurationManager.OpenMappedWebConfiguration(mapa, path)
         Try
             With webConfig
                 ' Each key must already exist in appSettings. A missing key makes Settings return
@@ -81,10 +86,13 @@ Public Class Configura
                 .AppSettings.Settings("MunicipioNM").Value = municipioNM
                 .AppSettings.Settings("DDD").Value = ddd
 
-                ' Saving web.config makes ASP.NET restart the application.
+                ' Only appSettings is written anew; the other sections keep their text.
                 .Save(ConfigurationSaveMode.Modified)
                 ' Lets ConfigurationManager.AppSettings return the new values in this process.
                 ConfigurationManager.RefreshSection("appSettings")
+                ' ASP.NET restarts the application after a save of web.config; Mono does not when
+                ' the application saves it itself, so the restart is asked for.
+                HttpRuntime.UnloadAppDomain()
             End With
 
             Return True
