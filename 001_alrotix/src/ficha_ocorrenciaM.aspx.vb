@@ -155,13 +155,13 @@ Public Class ficha_ocorrenciaM
         Dim vitimaNaoEstrID As Integer
 
         If m_DtR.Rows.Count > 0 Then
-            ' icount rises by one for each row whose VITIMAID differs from the first row's, and
-            ' the label shows icount + 1. For example, VITIMAIDs 7, 7, 9 are numbered 1, 1, 2,
-            ' while 7, 9, 9 are numbered 1, 2, 3.
+            ' Rows come ordered by VITIMAID; icount rises by one each time the victim changes, and
+            ' the label shows icount + 1. For example, VITIMAIDs 7, 9, 9 are numbered 1, 2, 2.
             vitimaNaoEstrID = Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID"))
             For Each linha As DataRow In m_DtR.Rows
                 If vitimaNaoEstrID <> Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID")) Then
                     icount += 1
+                    vitimaNaoEstrID = Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID"))
                 End If
                 Dim dtHr As String = DataHr.FormataDH(m_DtR.Rows(linhaCount).Item("DTHR").ToString)
 
@@ -198,115 +198,122 @@ Public Class ficha_ocorrenciaM
         Dim str As String
         Dim dtItem As DataTable
 
-        m_DtR = m_Itens.SelecionaAvE(OcoCodId.ToString, vitimaID)
+        ' One pass per victim, in the order and with the number of the victims section.
+        For Each vitima As DataRow In m_Itens.DadosVitima(OcoCodId.ToString).Rows
+            vitimaID = Convert.ToInt32(vitima.Item("VitimaId"))
+            icount += 1
+            linhaCount = 0
+            m_DtR = m_Itens.SelecionaAvE(OcoCodId.ToString, vitimaID)
 
-        If m_DtR.Rows.Count > 0 Then
-            For Each linha As DataRow In m_DtR.Rows
-                ' Convert.ToInt32 throws FormatException if TPAMBIENTEID is empty or not an
-                ' integer.
-                str = m_DtR.Rows(linhaCount).Item("TPAMBIENTEID").ToString
-                _tpambiente = Convert.ToInt32(str)
+            If m_DtR.Rows.Count > 0 Then
+                For Each linha As DataRow In m_DtR.Rows
+                    ' Convert.ToInt32 throws FormatException if TPAMBIENTEID is empty or not an
+                    ' integer.
+                    str = m_DtR.Rows(linhaCount).Item("TPAMBIENTEID").ToString
+                    _tpambiente = Convert.ToInt32(str)
 
-                tbString &= "<table width='100%' border='0' class='tb-vitimas-regulamentacao' cellspacing='0' cellpadding='0'>"
-                tbString &= " <tr>"
-                tbString &= " <td align='center' class='numero-vimitas'> <p class='numero-vitima'> " & linhaCount + 1 & "</p> Vítima  </td>"
-                tbString &= " <td style='padding:0;'>"
-                tbString &= " <table width='100%' class='dados-vitimas' border='0' cellspacing='0' cellpadding='0'>"
-                ' Header has 13 columns: the "A" code plus twelve assessment items. Items 202 to
-                ' 213 below fill those twelve cells in header order, so adding or removing an item
-                ' also needs a matching header cell.
-                tbString &= " <tr><th>A</th><th>Estado Conciê.</th><th>Pulso</th><th>Col. Pele</th><th>Respiração</th><th>PA Ini</th><th>PA Fim</th><th>FC</th><th>FR</th><th>Glasgow</th><th>Temp</th><th>Glicemia</th><th>Escore Trauma</th></tr>"
+                    tbString &= "<table width='100%' border='0' class='tb-vitimas-regulamentacao' cellspacing='0' cellpadding='0'>"
+                    tbString &= " <tr>"
+                    tbString &= " <td align='center' class='numero-vimitas'> <p class='numero-vitima'> " & icount & "</p> Vítima  </td>"
+                    tbString &= " <td style='padding:0;'>"
+                    tbString &= " <table width='100%' class='dados-vitimas' border='0' cellspacing='0' cellpadding='0'>"
+                    ' Header has 13 columns: the "A" code plus twelve assessment items. Items 202 to
+                    ' 213 below fill those twelve cells in header order, so adding or removing an item
+                    ' also needs a matching header cell.
+                    tbString &= " <tr><th>A</th><th>Estado Conciê.</th><th>Pulso</th><th>Col. Pele</th><th>Respiração</th><th>PA Ini</th><th>PA Fim</th><th>FC</th><th>FR</th><th>Glasgow</th><th>Temp</th><th>Glicemia</th><th>Escore Trauma</th></tr>"
 
-                ' Codes 1, 2 and 3 print as D, L and T. Any other code prints as its number.
-                If str = "1" Then
-                    str = "D"
-                ElseIf str = "2" Then
-                    str = "L"
-                ElseIf str = "3" Then
-                    str = "T"
-                End If
-                tbString &= "<td>" & Server.HtmlEncode(str) & "</td>"
+                    ' Codes 1, 2 and 3 print as D, L and T. Any other code prints as its number.
+                    If str = "1" Then
+                        str = "D"
+                    ElseIf str = "2" Then
+                        str = "L"
+                    ElseIf str = "3" Then
+                        str = "T"
+                    End If
+                    tbString &= "<td>" & Server.HtmlEncode(str) & "</td>"
 
-                _AvaliacaoItemID = "202"
+                    _AvaliacaoItemID = "202"
 
-                ' One query per item, so each row of m_DtR costs twelve AvaliacaoEstruturada
-                ' calls.
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    ' One query per item, so each row of m_DtR costs twelve AvaliacaoEstruturada
+                    ' calls.
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                ' dtItem must hold at least linhaCount + 1 rows, or indexing throws
-                ' IndexOutOfRangeException.
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    ' Each call returns the item's one row in this ficha. Scene items (202-205) show the
+                    ' chosen alternative; vital signs (206-213) the typed value, kept in PERGUNTATX.
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("ALTERNATIVADS").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "203"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "203"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("ALTERNATIVADS").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "204"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "204"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("ALTERNATIVADS").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "205"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "205"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("ALTERNATIVADS").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "206"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "206"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "207"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "207"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "208"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "208"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "209"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "209"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "210"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "210"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "211"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "211"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "212"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "212"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                _AvaliacaoItemID = "213"
-                dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
+                    dtItem.Clear()
+                    _AvaliacaoItemID = "213"
+                    dtItem = m_Itens.AvaliacaoEstruturada(OcoCodId.ToString, vitimaID.ToString, m_DtR.Rows(linhaCount).Item("FichaNM").ToString, _AvaliacaoItemID, _tpambiente.ToString)
 
-                tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(linhaCount).Item("ALTERNATIVADS").ToString) & "</td>"
+                    tbString &= "<td>" & Server.HtmlEncode(dtItem.Rows(0).Item("PERGUNTATX").ToString) & "</td>"
 
-                dtItem.Clear()
-                tbString &= "</table></td></tr></table>"
-            Next
-        End If
+                    dtItem.Clear()
+                    tbString &= "</table></td></tr></table>"
+                    linhaCount += 1
+                Next
+            End If
+        Next
         lit_AvEstruturada.Text = tbString
 
 
@@ -326,6 +333,7 @@ Public Class ficha_ocorrenciaM
             For Each linha As DataRow In m_DtR.Rows
                 If vitimaID <> Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID")) Then
                     icount += 1
+                    vitimaID = Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID"))
                 End If
 
                 tbString &= " <table class='tb-vitimas-regulamentacao' border='0' cellpadding='0' cellspacing='0' width='100%'>"
@@ -386,6 +394,7 @@ Public Class ficha_ocorrenciaM
             For Each linha As DataRow In m_DtR.Rows
                 If vitimaID <> Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID")) Then
                     icount += 1
+                    vitimaID = Convert.ToInt32(m_DtR.Rows(linhaCount).Item("VITIMAID"))
                 End If
 
                 tbString &= " <table class='tb-vitimas-regulamentacao' border='0' cellpadding='0' cellspacing='0' width='100%'>"

@@ -1,6 +1,6 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="alrotix.frm_Avaliacao_Estruturada" %>
 <%-- Structured evaluation of a victim of the occurrence held in Session("OcorrenciaID") (set by
-     frm_Solicitante.aspx). Handlers use Handles, except txPAchange (wired on txt_PA_Inicial).
+     frm_Solicitante.aspx, or on first load by ?OcorrenciaID=N). Handlers use Handles, except txPAchange (wired on txt_PA_Inicial).
      UpdatePanels the code calls .Update() on are Conditional. Client scripts: jQuery, select2,
      jQuery Masked Input and jScrollPane, copied from npm to ~/lib/ by 001_alrotix/copy-lib.sh. --%>
 <!DOCTYPE html>

@@ -28,6 +28,7 @@ Public Class frm_Avaliacao_Estruturada
             ' Keeps the incident id from the first load. The exit handlers clear
             ' Session("OcorrenciaID") before redirecting and still need this copy for the
             ' OcorrenciaPost query string.
+            If IsNumeric(Request("OcorrenciaID")) Then Session("OcorrenciaID") = Request("OcorrenciaID")
             ViewState("OcorrenciaIDPost") = Session("OcorrenciaID")
             lnk_paciente.Attributes.Add("onclick", "this.disabled='true';")
             lnk_conclusao.Attributes.Add("onclick", "this.disabled='true';")

@@ -4,9 +4,9 @@ Imports Xunit
 Imports alrotix
 
 ''' <summary>
-''' The tools on one occurrence: compact record, vehicle release, queue repair and full report over
-''' HTTP as an administrator of the test's own; the structured evaluation and the close through
-''' the classes frm_Avaliacao_Estruturada calls (its occurrence comes from a page outside this part).
+''' The tools on one occurrence over HTTP: compact record, vehicle release, queue repair and full
+''' report as an administrator of the test's own, the structured evaluation as a doctor; the
+''' closing rules through encerramento_validacao.
 ''' </summary>
 Public Class OcorrenciaTests
 
@@ -25,18 +25,43 @@ Public Class OcorrenciaTests
         Return id
     End Function
 
+    ''' <summary>
+    ''' A ficha of the structured evaluation, saved as lnk_confirma_Click saves it: the scene items
+    ''' (202 with the alternative given), then the vital signs (FC given, the others empty).
+    ''' </summary>
+    Private Shared Sub SalvaFicha(id As Long, vitima As Integer, ficha As Integer, alternativa As Integer, fc As String)
+        For pergunta = 202 To 214
+            avaliacao.registra_avaliacao(id.ToString, vitima.ToString, "36", "2", If(pergunta < 206, "45", "46"), pergunta.ToString,
+                                         If(pergunta = 202, alternativa, 0).ToString, If(pergunta < 206, "null", If(pergunta = 208, fc, "")), "1", ficha.ToString)
+        Next
+    End Sub
+
     <Fact>
-    Public Sub Ficha_resumida_mostra_a_ocorrencia_e_a_vitima()
+    Public Sub Ficha_resumida_e_relatorio_geral_mostram_as_avaliacoes_de_duas_vitimas()
         Dim dia = Ocorrencias.DiaLivre()
         Dim id = Ocorrencias.Cria(dia.AddHours(8))
         Ocorrencias.Completa(id)
-        Ocorrencias.CriaVitima(id, "F", 40)
+        Dim vitimas = {Ocorrencias.CriaVitima(id, "F", 40), Ocorrencias.CriaVitima(id, "M", 30)}
         Dim motivo = CStr(Banco.Valor("SELECT MotivoDS FROM Motivo m JOIN Ocorrencia o ON o.MotivoID = m.MotivoID WHERE o.OcorrenciaID = @id", "@id", id))
+        Dim alternativa = New Random().Next(900000, 999999)
+        Banco.Executa("DELETE FROM QUEST_ALTERNATIVA WHERE ALTERNATIVAID = @a INSERT INTO QUEST_ALTERNATIVA (ALTERNATIVAID, ALTERNATIVADS, QUESTIONARIOID, PERGUNTAID, ALTERNATIVAST, ALTERNATIVASQ) VALUES (@a, 'CONSCIENTE TESTE', 36, 202, 1, 1)", "@a", alternativa)
+        ' Two fichas of the first victim, one of the second.
+        SalvaFicha(id, vitimas(0), 1, alternativa, "FC181")
+        SalvaFicha(id, vitimas(0), 2, alternativa, "FC182")
+        SalvaFicha(id, vitimas(1), 1, alternativa, "FC183")
 
         nav.Abre("ficha_ocorrenciaM.aspx?OcoCodId=" & id)
         Assert.Equal(200, nav.Status)
         Assert.Matches("id=""lbl_numOcorrencia""[^>]*>" & id & "<", nav.Html)
         For Each texto In {"SOLICITANTE TESTE", motivo, "DAS FLORES", "VITIMA TESTE"}
+            Assert.Contains(texto, nav.Texto)
+        Next
+        ' Each ficha under its victim's number, with the scene alternative and the vital sign.
+        Assert.Matches("numero-vitima'> 1</p> Vítima(.|\n)*?CONSCIENTE TESTE(.|\n)*?>FC181<(.|\n)*?numero-vitima'> 1</p> Vítima(.|\n)*?>FC182<(.|\n)*?numero-vitima'> 2</p> Vítima(.|\n)*?>FC183<", nav.Texto)
+
+        Operadores.Entra(nav, apelido)
+        nav.Abre("RelatGeral_Ocorrencia.aspx?OcorrenciaID=" & id)
+        For Each texto In {"SITUAÇÃO DA VÍTIMA", "CONSCIENTE TESTE", "FC181", "FC182", "FC183"}
             Assert.Contains(texto, nav.Texto)
         Next
     End Sub
@@ -112,29 +137,48 @@ Public Class OcorrenciaTests
     End Sub
 
     <Fact>
-    Public Sub Avaliacao_gravada_na_ficha_seguinte_e_listada()
+    Public Sub Avaliacao_estruturada_gravada_listada_enfileirada_em_espera_e_encerrada()
         Dim id = Aberta()
-        Dim vitima = Ocorrencias.CriaVitima(id, "M", 30)
+        Dim vitimas = {Ocorrencias.CriaVitima(id, "M", 30), Ocorrencias.CriaVitima(id, "F", 8)}
         Dim alternativa = New Random().Next(900000, 999999)
         Banco.Executa("DELETE FROM QUEST_ALTERNATIVA WHERE ALTERNATIVAID = @a INSERT INTO QUEST_ALTERNATIVA (ALTERNATIVAID, ALTERNATIVADS, QUESTIONARIOID, PERGUNTAID, ALTERNATIVAST, ALTERNATIVASQ) VALUES (@a, 'CONSCIENTE TESTE', 36, 202, 1, 1) " &
-                      "INSERT INTO FichaOcorrenciaVitima (OcorrenciaID, VitimaID, FichaDistancia, FichaLocal, FichaTransporte) VALUES (@o, @v, 1, 1, 1)",
-                      "@a", alternativa, "@o", id, "@v", vitima)
+                      "INSERT INTO FichaOcorrenciaVitima (OcorrenciaID, VitimaID, FichaDistancia, FichaLocal, FichaTransporte) VALUES (@o, @v1, 1, 1, 1), (@o, @v2, 1, 1, 1)",
+                      "@a", alternativa, "@o", id, "@v1", vitimas(0), "@v2", vitimas(1))
+        ' Response times: the highest event reached is 7, which closes with grade 2.
+        Dim tempo = CInt(Banco.Valor("INSERT INTO TEMPO_RESPOSTA (OCORRENCIA_ID, DT_INICIO, FINALIZADO, ATIVO) VALUES (@o, GETDATE(), 0, 0) SELECT SCOPE_IDENTITY()", "@o", id))
+        Banco.Executa("INSERT INTO TEMPO_RESP_ITENS (COD_EVENTO_INICIO, COD_EVENTO_FIM, DT_INICIO_EVENTO, DT_FINAL_EVENTO, COD_TEMPO_RESP) VALUES (6, 7, GETDATE(), GETDATE(), @t)", "@t", tempo)
+        Dim pagina = "frm_Avaliacao_Estruturada.aspx?OcorrenciaID=" & id
+        Operadores.Entra(nav, Operadores.Cria("MEDICO", 0))
 
-        ' As lnk_confirma_Click: the ficha number of the type (2, on site), its counter moved on,
-        ' then one answer per question (a scene alternative and a vital sign shown here).
-        Dim ficha = avaliacao.busca_fichaNM(vitima.ToString, id.ToString).Rows(0)("FichaLocal").ToString
-        avaliacao.atualiza_ficha("FichaLocal", ficha, id.ToString, vitima.ToString)
-        avaliacao.registra_avaliacao(id.ToString, vitima.ToString, "36", "2", "45", "202", alternativa.ToString, "null", adminID.ToString, ficha)
-        avaliacao.registra_avaliacao(id.ToString, vitima.ToString, "36", "2", "46", "208", "0", "88", adminID.ToString, ficha)
+        nav.Abre(pagina)
+        Assert.Contains(">" & id & "<", nav.Html)
+        Assert.Contains("value=""" & vitimas(1) & """", nav.Html)
+        nav.Clica("lnk_confirma", Navegador.Campos("ddl_Paciente", vitimas(0).ToString, "rbd_tp_avalicao", "2", "ddl_P01", alternativa.ToString, "txt_FC", "88", "tx_satO2", "97"))
+        ' Thirteen answers in the victim's ficha 1 on site, listed with the scene item and the vital sign.
+        Assert.Equal(13, CInt(Banco.Valor("SELECT COUNT(*) FROM QuestionarioRespostas WHERE OcorrenciaID = @o AND VitimaID = @v AND FichaNM = 1 AND TPAMBIENTEID = 2", "@o", id, "@v", vitimas(0))))
+        Assert.Equal(2, CInt(Banco.Valor("SELECT FichaLocal FROM FichaOcorrenciaVitima WHERE OcorrenciaID = @o AND VitimaID = @v", "@o", id, "@v", vitimas(0))))
+        Assert.Matches("CONSCIENTE TESTE(.|\n)*>88<", nav.Html)
 
-        Assert.Equal(2, CInt(Banco.Valor("SELECT FichaLocal FROM FichaOcorrenciaVitima WHERE OcorrenciaID = @o AND VitimaID = @v", "@o", id, "@v", vitima)))
-        Assert.Equal(2, CInt(Banco.Valor("SELECT COUNT(*) FROM QuestionarioRespostas WHERE OcorrenciaID = @o", "@o", id)))
-        ' As CarregaGrid lists it: one ficha of type 2, with its answers.
-        Dim fichas = avaliacao.seleciona_ficha_questionario(id.ToString, vitima.ToString)
-        Assert.Equal(1, fichas.Rows.Count)
-        Assert.Equal("1/2", fichas.Rows(0)("FichaNM").ToString & "/" & fichas.Rows(0)("TPAMBIENTEID").ToString)
-        Assert.Equal("CONSCIENTE TESTE", avaliacao.seleciona_resposta(id.ToString, vitima.ToString, "1", "202", "2").Rows(0)("ALTERNATIVADS").ToString)
-        Assert.Equal("88", avaliacao.seleciona_resposta(id.ToString, vitima.ToString, "1", "208", "2").Rows(0)("PERGUNTATX").ToString)
+        ' Queue with the confirmed risk, then hold: each victim's open position moves to 94, then 93.
+        nav.Clica("lnk_Fila", Navegador.Campos("chk_classificarisco", "2"))
+        Assert.Equal(2, CInt(Banco.Valor("SELECT Risco_Comprovado FROM Ocorrencia WHERE OcorrenciaID = @o", "@o", id)))
+        Assert.Equal(2, CInt(Banco.Valor("SELECT COUNT(*) FROM PosicaoOcorrencias WHERE OcorrenciaID = @o AND OperadorDestino = 94 AND DestinoDTHR IS NULL", "@o", id)))
+        nav.Abre(pagina)
+        nav.Clica("lnk_Espera")
+        Assert.Equal(2, CInt(Banco.Valor("SELECT COUNT(*) FROM PosicaoOcorrencias WHERE OcorrenciaID = @o AND OperadorDestino = 93 AND DestinoDTHR IS NULL", "@o", id)))
+
+        ' Closing waits for the technical decision.
+        Banco.Executa("INSERT INTO HISTORICO_DECISAO_GESTORA (OCORRENCIAID, VITIMAID, STATUS) VALUES (@o, @v, 'N')", "@o", id, "@v", vitimas(0))
+        nav.Abre(pagina)
+        nav.Clica("lnk_Encerramento")
+        Assert.Contains("alert('DESCISÃO TÉCNICA NÃO FINALIZADA.')", nav.Html)
+        Assert.Null(Banco.Valor("SELECT OcorrenciaFinalDT FROM Ocorrencia WHERE OcorrenciaID = @o AND OcorrenciaFinalDT IS NOT NULL", "@o", id))
+        Banco.Executa("UPDATE HISTORICO_DECISAO_GESTORA SET STATUS = 'F' WHERE OCORRENCIAID = @o", "@o", id)
+        nav.Clica("lnk_Encerramento")
+        Assert.NotNull(Banco.Valor("SELECT OcorrenciaFinalDT FROM Ocorrencia WHERE OcorrenciaID = @o AND OcorrenciaFinalDT IS NOT NULL", "@o", id))
+        Assert.Equal(0, CInt(Banco.Valor("SELECT COUNT(*) FROM PosicaoOcorrencias WHERE OcorrenciaID = @o AND DestinoDTHR IS NULL", "@o", id)))
+        Assert.Equal(2, CInt(Banco.Valor("SELECT COUNT(*) FROM PosicaoOcorrencias WHERE OcorrenciaID = @o AND EncaminhamentoTP = 91", "@o", id)))
+        Assert.Equal("1/2", CStr(Banco.Valor("SELECT CAST(r.FINALIZADO AS varchar) + '/' + CAST(i.ATIVO AS varchar) FROM TEMPO_RESPOSTA r JOIN TEMPO_RESP_ITENS i ON i.COD_TEMPO_RESP = r.COD_TEMPO_RESP WHERE r.COD_TEMPO_RESP = @t", "@t", tempo)))
     End Sub
 
     <Fact>
@@ -144,10 +188,6 @@ Public Class OcorrenciaTests
         Dim medico = Operadores.Cria("MEDICO", 0), medicoID = Operadores.UltimoID
         Banco.Executa("INSERT INTO PosicaoOcorrencias (OcorrenciaID, VitimaID, OrigemDTHR, OperadorOrigem, OperadorDestino, OperadorID, RegistroDT) VALUES (@o, @v, @d, 1, @m, 1, @d)",
                       "@o", id, "@v", vitima, "@d", Date.Now.AddMinutes(-20), "@m", medicoID)
-        ' Response times: the highest event reached is 7.
-        Dim tempo = CInt(Banco.Valor("INSERT INTO TEMPO_RESPOSTA (OCORRENCIA_ID, DT_INICIO, FINALIZADO, ATIVO) VALUES (@o, GETDATE(), 0, 0) SELECT SCOPE_IDENTITY()", "@o", id))
-        Banco.Executa("INSERT INTO TEMPO_RESP_ITENS (COD_EVENTO_INICIO, COD_EVENTO_FIM, DT_INICIO_EVENTO, DT_FINAL_EVENTO, COD_TEMPO_RESP) VALUES (6, 7, GETDATE(), GETDATE(), @t)", "@t", tempo)
-
         Ocorrencias.CriaEnvio(id, "USA")
         Banco.Executa("UPDATE FORMEQUIPE_SolicitacaoVeiculo SET StatusEnvio = 0 WHERE OcorrenciaID = @o", "@o", id)
         Assert.Equal("1", encerramento_validacao.Encerramento(id.ToString, "MEDICO"))
@@ -157,16 +197,6 @@ Public Class OcorrenciaTests
         ' A doctor held it: only a doctor may close it.
         Assert.Equal("4", encerramento_validacao.Encerramento(id.ToString, "TARM"))
         Assert.Equal("0", encerramento_validacao.Encerramento(id.ToString, "MEDICO"))
-
-        ' As lnk_Encerramento_Click on 0.
-        ocorrencia.Atualiza_PosicaoOcorrencia(id.ToString, medicoID.ToString, "", 0, 91, "Encerramento")
-        Dim info = ocorrencia.Seleciona_Info_Ocorrencia(id.ToString)
-        ocorrencia.Estatistica_Telefone(id.ToString, medicoID.ToString, info.Rows(0)("telefoneDDD"), info.Rows(0)("telefoneNM"), info.Rows(0)("LigacaoTPID"))
-        ocorrencia.registraTempoResposta(id, medicoID, 0, Date.Now, 0, 2)
-
-        Assert.NotNull(Banco.Valor("SELECT OcorrenciaFinalDT FROM Ocorrencia WHERE OcorrenciaID = @o AND OcorrenciaFinalDT IS NOT NULL", "@o", id))
-        Assert.Equal(91, CInt(Banco.Valor("SELECT EncaminhamentoTP FROM PosicaoOcorrencias WHERE OcorrenciaID = @o AND DestinoDTHR IS NOT NULL", "@o", id)))
-        Assert.Equal("1/2", CStr(Banco.Valor("SELECT CAST(r.FINALIZADO AS varchar) + '/' + CAST(i.ATIVO AS varchar) FROM TEMPO_RESPOSTA r JOIN TEMPO_RESP_ITENS i ON i.COD_TEMPO_RESP = r.COD_TEMPO_RESP WHERE r.COD_TEMPO_RESP = @t", "@t", tempo)))
     End Sub
 
     <Fact>

@@ -16,15 +16,18 @@ Public Module Ocorrencias
         Return dia
     End Function
 
-    ''' <summary>An occurrence of that day (id yyMMdd plus a counter), closed unless told otherwise.</summary>
+    ''' <summary>
+    ''' An occurrence of that day (id yyMMdd plus a counter), closed unless told otherwise; its
+    ''' confirmed risk is 90 (none yet), as Reg_Ocorrencia opens one.
+    ''' </summary>
     Public Function Cria(dtHr As Date, Optional fechada As Boolean = True, Optional ligacaoTP As Integer = 11,
                          Optional motivoID As Object = Nothing, Optional municipioID As Integer = 3550308,
                          Optional telefone As String = "33334444") As Long
         contador += 1
         Dim id = CLng(dtHr.ToString("yyMMdd") & ((sorteio.Next(0, 9000) + contador) Mod 10000).ToString("0000"))
         Banco.Executa("DELETE FROM Ocorrencia WHERE OcorrenciaID = @id", "@id", id)
-        Banco.Executa("INSERT INTO Ocorrencia (OcorrenciaID, DtHr, RegistroDT, TelefoneDDD, TelefoneNM, LigacaoTPID, RISCOCOD, MunicipioID, EstadoID, OperadorID, OrigemOcoCOD, MotivoID, OcorrenciaApelido, OcorrenciaFinalDT) " &
-                      "VALUES (@id, @dt, @dt, '11', @tel, @lig, 1, @mun, '35', 1, 1, @motivo, @apelido, @fim)",
+        Banco.Executa("INSERT INTO Ocorrencia (OcorrenciaID, DtHr, RegistroDT, TelefoneDDD, TelefoneNM, LigacaoTPID, RISCOCOD, MunicipioID, EstadoID, OperadorID, OrigemOcoCOD, MotivoID, OcorrenciaApelido, OcorrenciaFinalDT, Risco_Comprovado) " &
+                      "VALUES (@id, @dt, @dt, '11', @tel, @lig, 1, @mun, '35', 1, 1, @motivo, @apelido, @fim, 90)",
                       "@id", id, "@dt", dtHr, "@tel", telefone, "@lig", ligacaoTP, "@mun", municipioID, "@motivo", motivoID,
                       "@apelido", "OCORRENCIA " & id, "@fim", If(fechada, CObj(dtHr.AddMinutes(30)), Nothing))
         Return id
