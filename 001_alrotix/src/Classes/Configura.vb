@@ -71,12 +71,14 @@ Public Class Configura
         End Try
 
         Dim path As String = System.Web.HttpContext.Current.Request.ApplicationPath
-        ' A configuration mapped to the site's folder reads web.config alone. Mono's
-        ' OpenWebConfiguration hands back the one its runtime shares, whose save rewrites every
-        ' section the runtime has read and drops the connection strings.
+        Dim webConfig As System.Configuration.Configuration = WebConfigurationManager.OpenWebConfiguration(path)
+        ' Mono hands OpenWebConfiguration the configuration its runtime shares: saving it puts the
+        ' new values in this process, but rewrites every section the runtime has read and drops
+        ' the connection strings. A configuration mapped to the site's folder, read now, writes
+        ' web.config again afterwards with only appSettings changed.
         Dim mapa As New WebConfigurationFileMap()
         mapa.VirtualDirectories.Add(path, New VirtualDirectoryMapping(HttpRuntime.AppDomainAppPath, True))
-        Dim webConfig As System.Configuration.Configuration = WebConfigurationManager.OpenMappedWebConfiguration(mapa, path)
+        Dim arquivo As System.Configuration.Configuration = WebConfigurationManager.OpenMappedWebConfiguration(mapa, path)
         Try
             With webConfig
                 ' Each key must already exist in appSettings. A missing key makes Settings return
@@ -86,14 +88,15 @@ Public Class Configura
                 .AppSettings.Settings("MunicipioNM").Value = municipioNM
                 .AppSettings.Settings("DDD").Value = ddd
 
-                ' Only appSettings is written anew; the other sections keep their text.
+                ' Saving web.config makes ASP.NET restart the application.
                 .Save(ConfigurationSaveMode.Modified)
                 ' Lets ConfigurationManager.AppSettings return the new values in this process.
                 ConfigurationManager.RefreshSection("appSettings")
-                ' ASP.NET restarts the application after a save of web.config; Mono does not when
-                ' the application saves it itself, so the restart is asked for.
-                HttpRuntime.UnloadAppDomain()
             End With
+            For Each chave In {"EstadoID", "MunicipioID", "MunicipioNM", "DDD"}
+                arquivo.AppSettings.Settings(chave).Value = webConfig.AppSettings.Settings(chave).Value
+            Next
+            arquivo.Save(ConfigurationSaveMode.Modified)
 
             Return True
         Catch ex As Exception
