@@ -25,6 +25,13 @@ Public Class OcorrenciaTests
         Return id
     End Function
 
+    ''' <summary>An alternative of question 202 (the victim's situation), CONSCIENTE TESTE; returns its id.</summary>
+    Private Shared Function Alternativa202() As Integer
+        Dim alternativa = New Random().Next(900000, 999999)
+        Banco.Executa("DELETE FROM QUEST_ALTERNATIVA WHERE ALTERNATIVAID = @a INSERT INTO QUEST_ALTERNATIVA (ALTERNATIVAID, ALTERNATIVADS, QUESTIONARIOID, PERGUNTAID, ALTERNATIVAST, ALTERNATIVASQ) VALUES (@a, 'CONSCIENTE TESTE', 36, 202, 1, 1)", "@a", alternativa)
+        Return alternativa
+    End Function
+
     ''' <summary>
     ''' A ficha of the structured evaluation, saved as lnk_confirma_Click saves it: the scene items
     ''' (202 with the alternative given), then the vital signs (FC given, the others empty).
@@ -43,8 +50,7 @@ Public Class OcorrenciaTests
         Ocorrencias.Completa(id)
         Dim vitimas = {Ocorrencias.CriaVitima(id, "F", 40), Ocorrencias.CriaVitima(id, "M", 30)}
         Dim motivo = CStr(Banco.Valor("SELECT MotivoDS FROM Motivo m JOIN Ocorrencia o ON o.MotivoID = m.MotivoID WHERE o.OcorrenciaID = @id", "@id", id))
-        Dim alternativa = New Random().Next(900000, 999999)
-        Banco.Executa("DELETE FROM QUEST_ALTERNATIVA WHERE ALTERNATIVAID = @a INSERT INTO QUEST_ALTERNATIVA (ALTERNATIVAID, ALTERNATIVADS, QUESTIONARIOID, PERGUNTAID, ALTERNATIVAST, ALTERNATIVASQ) VALUES (@a, 'CONSCIENTE TESTE', 36, 202, 1, 1)", "@a", alternativa)
+        Dim alternativa = Alternativa202()
         ' Two fichas of the first victim, one of the second.
         SalvaFicha(id, vitimas(0), 1, alternativa, "FC181")
         SalvaFicha(id, vitimas(0), 2, alternativa, "FC182")
@@ -140,10 +146,9 @@ Public Class OcorrenciaTests
     Public Sub Avaliacao_estruturada_gravada_listada_enfileirada_em_espera_e_encerrada()
         Dim id = Aberta()
         Dim vitimas = {Ocorrencias.CriaVitima(id, "M", 30), Ocorrencias.CriaVitima(id, "F", 8)}
-        Dim alternativa = New Random().Next(900000, 999999)
-        Banco.Executa("DELETE FROM QUEST_ALTERNATIVA WHERE ALTERNATIVAID = @a INSERT INTO QUEST_ALTERNATIVA (ALTERNATIVAID, ALTERNATIVADS, QUESTIONARIOID, PERGUNTAID, ALTERNATIVAST, ALTERNATIVASQ) VALUES (@a, 'CONSCIENTE TESTE', 36, 202, 1, 1) " &
-                      "INSERT INTO FichaOcorrenciaVitima (OcorrenciaID, VitimaID, FichaDistancia, FichaLocal, FichaTransporte) VALUES (@o, @v1, 1, 1, 1), (@o, @v2, 1, 1, 1)",
-                      "@a", alternativa, "@o", id, "@v1", vitimas(0), "@v2", vitimas(1))
+        Dim alternativa = Alternativa202()
+        Banco.Executa("INSERT INTO FichaOcorrenciaVitima (OcorrenciaID, VitimaID, FichaDistancia, FichaLocal, FichaTransporte) VALUES (@o, @v1, 1, 1, 1), (@o, @v2, 1, 1, 1)",
+                      "@o", id, "@v1", vitimas(0), "@v2", vitimas(1))
         ' Response times: the highest event reached is 7, which closes with grade 2.
         Dim tempo = CInt(Banco.Valor("INSERT INTO TEMPO_RESPOSTA (OCORRENCIA_ID, DT_INICIO, FINALIZADO, ATIVO) VALUES (@o, GETDATE(), 0, 0) SELECT SCOPE_IDENTITY()", "@o", id))
         Banco.Executa("INSERT INTO TEMPO_RESP_ITENS (COD_EVENTO_INICIO, COD_EVENTO_FIM, DT_INICIO_EVENTO, DT_FINAL_EVENTO, COD_TEMPO_RESP) VALUES (6, 7, GETDATE(), GETDATE(), @t)", "@t", tempo)
