@@ -302,9 +302,11 @@ Public Class R3EnvioVeiculos
             ColunasMun = 1
         End If
 
-        For RowCount As Integer = CType(sender, GridView).Rows.Count - 2 To 0 Step -1
-            Dim gridViewRow As GridViewRow = CType(sender, GridView).Rows(RowCount)
-            Dim gridViewRowPrevious As GridViewRow = CType(sender, GridView).Rows(RowCount + 1)
+        ' The screen grid and the export grid (GridExcel) both come here.
+        Dim grade As GridView = CType(sender, GridView)
+        For RowCount As Integer = grade.Rows.Count - 2 To 0 Step -1
+            Dim gridViewRow As GridViewRow = grade.Rows(RowCount)
+            Dim gridViewRowPrevious As GridViewRow = grade.Rows(RowCount + 1)
 
             For ColCount As Integer = 0 To ColunasMun - 1
                 If gridViewRowPrevious.Cells(ColCount).Text = "zTOTAL" Then
