@@ -127,8 +127,8 @@ namespace COMCRIPTO
 				cs.Read(bytOutput, 0, bytOutput.Length);
 				ms.Close();
 				cs.Close();
-			} catch (Exception erros) {
-				return "MESSAGEM: " + erros.Message + "<br><br> ERRO: " + erros.Source;
+			} catch (Exception) {
+				throw;
 			}
 			
 			//Converte em String o resultado e elimina os caracteres Nulos

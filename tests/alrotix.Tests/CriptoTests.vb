@@ -10,6 +10,9 @@ Public Class CriptoTests
         Assert.NotEqual("senha123", cifra)
         Assert.Equal(cifra, New clsCripto().fctCriptografa("senha123"))
         Assert.Equal("senha123", cripto.fctDescriptografa(cifra))
+        Dim alterada = Convert.FromBase64String(cifra)
+        alterada(0) = alterada(0) Xor CByte(1)
+        Assert.ThrowsAny(Of Security.Cryptography.CryptographicException)(Function() cripto.fctDescriptografa(Convert.ToBase64String(alterada)))
     End Sub
 
 End Class
