@@ -116,20 +116,16 @@ namespace COMCRIPTO
             //prepara a criptografia para leitura
             ms = new MemoryStream(bytInput);
 			
-            try {
-				//cria o fluxo para descriptografar
-				//o fluxo criptografico é aberto sobre a memoria ms
-				
-				System.Security.Cryptography.CryptoStream cs = new System.Security.Cryptography.CryptoStream(ms, 
-					RMCrypto.CreateDecryptor(bytKey, bytIV), 
-					System.Security.Cryptography.CryptoStreamMode.Read);
-				//Inicia a leitura do fluxo de dados
-				cs.Read(bytOutput, 0, bytOutput.Length);
-				ms.Close();
-				cs.Close();
-			} catch (Exception) {
-				throw;
-			}
+			//cria o fluxo para descriptografar
+			//o fluxo criptografico é aberto sobre a memoria ms
+			
+			System.Security.Cryptography.CryptoStream cs = new System.Security.Cryptography.CryptoStream(ms, 
+				RMCrypto.CreateDecryptor(bytKey, bytIV), 
+				System.Security.Cryptography.CryptoStreamMode.Read);
+			//Inicia a leitura do fluxo de dados
+			cs.Read(bytOutput, 0, bytOutput.Length);
+			ms.Close();
+			cs.Close();
 			
 			//Converte em String o resultado e elimina os caracteres Nulos
 			return fctVerificaCaracteresNulos(System.Text.Encoding.ASCII.GetString(bytOutput));
