@@ -9,10 +9,10 @@ namespace COMCRIPTO
 {
     public class clsCripto
 	{
-		private string strCahveCripto;
+		private string strChaveCripto;
 		public clsCripto() //Nova Classe
 		{
-			strCahveCripto = "YOUR_ENCRYPTION_KEY";
+			strChaveCripto = "YOUR_ENCRYPTION_KEY";
 		}
 
 		public string fctCriptografa(string vstrTextToBeEncrypted)
@@ -40,16 +40,16 @@ namespace COMCRIPTO
 			
 			//Verifica se a chave tem 32 caracteres se não tiver adiciona anticheio para completar
 			int intLen;
-			intLen = Strings.Len(strCahveCripto);
+			intLen = Strings.Len(strChaveCripto);
 			if (intLen >= 32) {
-				strCahveCripto = Strings.Left(strCahveCripto, 32);
+				strChaveCripto = Strings.Left(strChaveCripto, 32);
 			} else {
-				intLen = Strings.Len(strCahveCripto);
+				intLen = Strings.Len(strChaveCripto);
 				int intCharCut = 32 - intLen;
-				strCahveCripto = strCahveCripto + Strings.StrDup(intCharCut, "X");
+				strChaveCripto = strChaveCripto + Strings.StrDup(intCharCut, "X");
 			}
 			//Converte a chave para bytes
-			byte[] bytKey = System.Text.Encoding.ASCII.GetBytes(strCahveCripto.ToCharArray());
+			byte[] bytKey = System.Text.Encoding.ASCII.GetBytes(strChaveCripto.ToCharArray());
             
             //Chama a classe criptografica
             RijndaelManaged RMCrypto = new RijndaelManaged();
@@ -98,17 +98,17 @@ namespace COMCRIPTO
 			
 			//Verifica se a chave tem 32 caracteres se não tiver adiciona anticheio para completar
 			int intLen;
-			intLen = Strings.Len(strCahveCripto);
+			intLen = Strings.Len(strChaveCripto);
 			if (intLen >= 32) {
-				strCahveCripto = Strings.Left(strCahveCripto, 32);
+				strChaveCripto = Strings.Left(strChaveCripto, 32);
 			} else {
-				intLen = Strings.Len(strCahveCripto);
+				intLen = Strings.Len(strChaveCripto);
 				int intCharCut = 32 - intLen;
-				strCahveCripto = strCahveCripto + Strings.StrDup(intCharCut, "X");
+				strChaveCripto = strChaveCripto + Strings.StrDup(intCharCut, "X");
 			}
 			
 			//Converte a chave para bytes
-			byte[] bytKey = System.Text.Encoding.ASCII.GetBytes(strCahveCripto.ToCharArray());
+			byte[] bytKey = System.Text.Encoding.ASCII.GetBytes(strChaveCripto.ToCharArray());
 			
             //Cria o buffer de saida com o tamanho da entrada + 1
             byte[] bytOutput = new byte[bytInput.Length + 1];
