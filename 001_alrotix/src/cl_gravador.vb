@@ -45,11 +45,11 @@ Public Class cl_gravador
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
 
-    Public Shared Function busca_gravacao(ByVal str_ocorrenciaID As String) As DataTable
+    Public Shared Function busca_gravacao(ByVal str_nome_arquivo_gravacao As String) As DataTable
         Dim cmd As Common.DbCommand
         cmd = Acesso_Dados.CreateCommand
         cmd.CommandText = "SELECT MP3 FROM INT_GRAVADOR WHERE NomeArquivoGravacao =@nomeArquivo"
-        adiciona_parametro(cmd, "@nomeArquivo", str_ocorrenciaID)
+        adiciona_parametro(cmd, "@nomeArquivo", str_nome_arquivo_gravacao)
 
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
