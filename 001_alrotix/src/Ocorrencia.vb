@@ -1217,7 +1217,7 @@ Public Class ocorrencia
 
     Public Shared Sub Atualiza_Endereco_BaseGarvezo(ByVal solicNM As String, ByVal telefoneDDD As String, ByVal telefoneNM As String, _
                                    ByVal logradouroTP_Solic As String, ByVal logradouroNM_Solic As String, _
-                                   ByVal nummero_Solic As String, ByVal bairroNM_Solic As String, ByVal bairroCOD_Solic As Integer, _
+                                   ByVal numero_Solic As String, ByVal bairroNM_Solic As String, ByVal bairroCOD_Solic As Integer, _
                            ByVal pref_Solic As String, ByVal estadoID_Solic As String, ByVal municipioID_Solic As String, usuarioID As Integer, ByVal ocorrenciaID As Long) 'Incluir Ocorrencia 'Atualizar Endereco do Solicitante
 
         Dim strSql As New StringBuilder
@@ -1291,7 +1291,7 @@ Public Class ocorrencia
 
             .Parameters.Add("@LogradouroTP", SqlDbType.VarChar).Value = logradouroTP_Solic
             .Parameters.Add("@Logradouro", SqlDbType.VarChar).Value = logradouroNM_Solic
-            .Parameters.Add("@Numero", SqlDbType.VarChar).Value = nummero_Solic
+            .Parameters.Add("@Numero", SqlDbType.VarChar).Value = numero_Solic
             .Parameters.Add("@Bairro", SqlDbType.VarChar).Value = bairroNM_Solic
             .Parameters.Add("@Cod_Bairro", SqlDbType.Int).Value = bairroCOD_Solic
             .Parameters.Add("@ReferenciaDS", SqlDbType.VarChar).Value = pref_Solic
@@ -1323,7 +1323,7 @@ Public Class ocorrencia
 
     Public Shared Sub Atualiza_Endereco_Solicitante(ByVal solicNM As String, ByVal telefoneDDD As String, ByVal telefoneNM As String, _
                                ByVal logradouroTP_Solic As String, ByVal logradouroNM_Solic As String, _
-                               ByVal nummero_Solic As String, ByVal bairroNM_Solic As String, ByVal complementoSolic As String, ByVal bairroCOD_Solic As String, _
+                               ByVal numero_Solic As String, ByVal bairroNM_Solic As String, ByVal complementoSolic As String, ByVal bairroCOD_Solic As String, _
                        ByVal pref_Solic As String, ByVal estadoID_Solic As String, ByVal municipioID_Solic As String, usuarioID As String, ByVal ocorrenciaID As String) 'Incluir Ocorrencia 'Atualizar Endereco do Solicitante
 
         Dim strSql As New StringBuilder
@@ -1335,7 +1335,7 @@ Public Class ocorrencia
         strSql.AppendLine(" TelefoneNM = @telefoneNM, ")
         strSql.AppendLine(" LogradouroTP = @logradouroTP_Solic, ")
         strSql.AppendLine(" Logradouro = @logradouroNM_Solic, ")
-        strSql.AppendLine(" Numero = @nummero_Solic, ")
+        strSql.AppendLine(" Numero = @numero_Solic, ")
         strSql.AppendLine(" Bairro = @bairroNM_Solic, ")
         strSql.AppendLine(" Complemento = @complementoSolic, ")
         strSql.AppendLine(" Cod_Bairro = @bairroCOD_Solic, ")
@@ -1356,7 +1356,7 @@ Public Class ocorrencia
             .Parameters.Add("@telefoneNM", SqlDbType.VarChar).Value = telefoneNM
             .Parameters.Add("@logradouroTP_Solic", SqlDbType.VarChar).Value = logradouroTP_Solic
             .Parameters.Add("@logradouroNM_Solic", SqlDbType.VarChar).Value = logradouroNM_Solic
-            .Parameters.Add("@nummero_Solic", SqlDbType.VarChar).Value = nummero_Solic
+            .Parameters.Add("@numero_Solic", SqlDbType.VarChar).Value = numero_Solic
             .Parameters.Add("@bairroNM_Solic", SqlDbType.VarChar).Value = bairroNM_Solic
             .Parameters.Add("@complementoSolic", SqlDbType.VarChar).Value = complementoSolic
             .Parameters.Add("@bairroCOD_Solic", SqlDbType.Int).Value = bairroCOD_Solic
@@ -1378,7 +1378,7 @@ Public Class ocorrencia
 
     Public Shared Sub Atualiza_Dados_Ocorrencia(ByVal telefoneDDD As String, ByVal telefoneNM As String, _
                                ByVal logradouroTP_Oco As String, ByVal logradouroNM_Oco As String, _
-                               ByVal nummero_Oco As String, ByVal bairroNM_oco As String, ByVal complementoOco As String, ByVal bairroCOD_Oco As String, _
+                               ByVal numero_Oco As String, ByVal bairroNM_oco As String, ByVal complementoOco As String, ByVal bairroCOD_Oco As String, _
                        ByVal pref_Oco As String, ByVal estadoID_Oco As String, ByVal municipioID_Oco As String, usuarioID As String, ByVal origem_Ocorrencia As String, ByVal ocorrenciaID As String, ByVal motivoID As String _
                        , ByVal tipoID As String, ByVal tp_ligacao As String, ByVal apelido As String, ByVal queixa As String) 'Incluir Ocorrencia 'Atualizar Endereco da Ocorrencia
 
@@ -1393,7 +1393,7 @@ Public Class ocorrencia
         strSql.AppendLine(" TelefoneNM = @telefoneNM ,")
         strSql.AppendLine(" LogradouroTP = @logradouroTP_Oco ,")
         strSql.AppendLine(" Logradouro = @logradouroNM_Oco ,")
-        strSql.AppendLine(" Numero = @nummero_Oco ,")
+        strSql.AppendLine(" Numero = @numero_Oco ,")
         strSql.AppendLine(" Bairro = @bairroNM_oco ,")
         strSql.AppendLine(" Complemento = @complementoOco ,")
         strSql.AppendLine(" Cod_Bairro = @bairroCOD_Oco ,")
@@ -1419,7 +1419,7 @@ Public Class ocorrencia
             .Parameters.Add("@telefoneNM", SqlDbType.VarChar).Value = telefoneNM
             .Parameters.Add("@logradouroTP_Oco", SqlDbType.VarChar).Value = logradouroTP_Oco
             .Parameters.Add("@logradouroNM_Oco", SqlDbType.VarChar).Value = logradouroNM_Oco
-            .Parameters.Add("@nummero_Oco", SqlDbType.VarChar).Value = nummero_Oco
+            .Parameters.Add("@numero_Oco", SqlDbType.VarChar).Value = numero_Oco
             .Parameters.Add("@bairroNM_oco", SqlDbType.VarChar).Value = bairroNM_oco
             .Parameters.Add("@complementoOco", SqlDbType.VarChar).Value = complementoOco
             .Parameters.Add("@bairroCOD_Oco", SqlDbType.Int).Value = bairroCOD_Oco
@@ -2140,11 +2140,11 @@ Public Class ocorrencia
 #End Region
 
     '23102017
-    Public Shared Function Busca_Tempo_Oco(ByVal ocorrrenciaID As String) As DataTable
+    Public Shared Function Busca_Tempo_Oco(ByVal ocorrenciaID As String) As DataTable
 
         Dim cmd As DbCommand = Acesso_Dados.CreateCommand()
         cmd.CommandText = "select DTHR from Ocorrencia (nolock) where ocorrenciaID = @ocorrenciaID"
-        cmd.Parameters.Add(New SqlParameter("@ocorrenciaID", ocorrrenciaID))
+        cmd.Parameters.Add(New SqlParameter("@ocorrenciaID", ocorrenciaID))
 
         Return Acesso_Dados.ExecuteReader(cmd)
 
