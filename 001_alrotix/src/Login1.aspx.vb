@@ -82,10 +82,10 @@ Public Class Login1
                 lbl_Versao.Text = dr.Rows(0)("Valor")
                 dr.Clear()
             Catch ex As Exception
-                Dim strScripe As String
+                Dim strScript As String
 
-                strScripe = "Não foi Possível Conexão com o Banco de Dados - ERRO: 0001 "
-                ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "mensagem", "alert('" & strScripe & "');", True)
+                strScript = "Não foi Possível Conexão com o Banco de Dados - ERRO: 0001 "
+                ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "mensagem", "alert('" & strScript & "');", True)
 
                 Response.Redirect("~/ConfigCRU/config.aspx?conf=bd")
                 Exit Sub
@@ -182,11 +182,11 @@ Public Class Login1
             txtRegional.Text = ConfigurationManager.AppSettings("MunicipioNM")
             txtRegional.Enabled = False
 
-            Dim strScripeLocalizacao As String = "form1.txtUsuario.focus();"
-            Page.ClientScript.RegisterStartupScript(Me.GetType(), "script_Focus", strScripeLocalizacao, True)
+            Dim strScriptLocalizacao As String = "form1.txtUsuario.focus();"
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "script_Focus", strScriptLocalizacao, True)
         Else
-            Dim strScripeLocalizacao As String = "form1.txtUsuario.focus();"
-            Page.ClientScript.RegisterStartupScript(Me.GetType(), "script_Focus", strScripeLocalizacao, True)
+            Dim strScriptLocalizacao As String = "form1.txtUsuario.focus();"
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "script_Focus", strScriptLocalizacao, True)
             Exit Sub
         End If
     End Sub
