@@ -21,12 +21,12 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         If Not IsPostBack Then
             Dim dtInicio As Date
-            Dim dtFino As Date = Date.Now
-            dtInicio = dtFino.AddDays(-30)
+            Dim dtFinal As Date = Date.Now
+            dtInicio = dtFinal.AddDays(-30)
 
-            CarregaBoxes(dtInicio, dtFino)
-            RelatorioPadrao(dtInicio, dtFino)
-            lb_periodo.Text = "Período de " & String.Format("{0:dd/MM/yyyy}", dtInicio) & " à " & String.Format("{0:dd/MM/yyyy}", dtFino) & " - Gerado na data de " & String.Format("{0:dd/MM/yyyy HH:mm:ss}", Date.Now)
+            CarregaBoxes(dtInicio, dtFinal)
+            RelatorioPadrao(dtInicio, dtFinal)
+            lb_periodo.Text = "Período de " & String.Format("{0:dd/MM/yyyy}", dtInicio) & " à " & String.Format("{0:dd/MM/yyyy}", dtFinal) & " - Gerado na data de " & String.Format("{0:dd/MM/yyyy HH:mm:ss}", Date.Now)
         End If
     End Sub
 
@@ -102,11 +102,11 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
         If GridRel.Rows.Count > 0 Then
-            Dim json As Integer
+            Dim ultimaLinha As Integer
             If GridRel.Rows.Count < 40 Then
-                json = GridRel.Rows.Count - 1
+                ultimaLinha = GridRel.Rows.Count - 1
             ElseIf GridRel.PageIndex = GridRel.PageCount - 1 Then
-                json = GridRel.Rows.Count - 1
+                ultimaLinha = GridRel.Rows.Count - 1
             End If
 
             GridExcel.DataSource = tbGrid

@@ -99,11 +99,11 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
         If GridRel.Rows.Count > 0 Then
-            Dim json As Integer
+            Dim ultimaLinha As Integer
             If GridRel.Rows.Count < 20 Then
-                json = GridRel.Rows.Count - 1
+                ultimaLinha = GridRel.Rows.Count - 1
             ElseIf GridRel.PageIndex = GridRel.PageCount - 1 Then
-                json = GridRel.Rows.Count - 1
+                ultimaLinha = GridRel.Rows.Count - 1
             End If
 
             GridExcel.DataSource = tbGrid
