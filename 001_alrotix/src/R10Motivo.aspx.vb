@@ -191,7 +191,7 @@ Public Class R10Motivo
         box_municipio_selecionado.Items.Clear()
     End Sub
 
-    Protected Sub dd_tipo_OnOndexChanged(sender As Object, e As EventArgs) Handles dd_tipo.SelectedIndexChanged
+    Protected Sub dd_tipo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles dd_tipo.SelectedIndexChanged
         Dim dtInicio As DateTime
         Dim dtFim As DateTime
 

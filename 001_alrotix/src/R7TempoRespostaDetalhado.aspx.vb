@@ -15,9 +15,9 @@ Public Class R7TempoRespostaDetalhado
             dd_municipio.DataBind()
             ' Added after DataBind because binding replaces the item list. The value "0" is what
             ' gets sent when no single municipality is chosen.
-            Dim nhum As New ListItem("TODOS", CStr(0))
-            nhum.Selected = True
-            dd_municipio.Items.Add(nhum)
+            Dim liTodos As New ListItem("TODOS", CStr(0))
+            liTodos.Selected = True
+            dd_municipio.Items.Add(liTodos)
             dd_municipio.SelectedValue = CStr(0)
             RelatorioPadrao()
             lb_periodo.Text = "Período de " + _
@@ -32,8 +32,8 @@ Public Class R7TempoRespostaDetalhado
         lb_aviso.Visible = False
         Dim cboMunicipioValue = dd_municipio.SelectedValue.ToString()
         ' True only when the selected value is "mes".
-        Dim intervaloAnual As Boolean = IIf(rd_dateType.Text = "mes", True, False)
-        tbGrid = Classes.Relatorio.TempoRespostaDetalhado(1, Classes.RelFiltro.DtInicioPadrao(), Classes.RelFiltro.DtFinalPadrao(), cboMunicipioValue, intervaloAnual)
+        Dim isMes As Boolean = IIf(rd_dateType.Text = "mes", True, False)
+        tbGrid = Classes.Relatorio.TempoRespostaDetalhado(1, Classes.RelFiltro.DtInicioPadrao(), Classes.RelFiltro.DtFinalPadrao(), cboMunicipioValue, isMes)
         GridRel.DataSource = tbGrid
         GridRel.DataBind()
 
@@ -91,8 +91,8 @@ Public Class R7TempoRespostaDetalhado
             tbGrid.Clear()
             lb_aviso.Visible = False
             Dim cboMunicipioValue = dd_municipio.SelectedValue.ToString()
-            Dim intervaloAnual As Boolean = IIf(rd_dateType.Text = "mes", True, False)
-            tbGrid = Classes.Relatorio.TempoRespostaDetalhado(1, DtInicio, DtFinal, cboMunicipioValue, intervaloAnual)
+            Dim isMes As Boolean = IIf(rd_dateType.Text = "mes", True, False)
+            tbGrid = Classes.Relatorio.TempoRespostaDetalhado(1, DtInicio, DtFinal, cboMunicipioValue, isMes)
             GridRel.DataSource = tbGrid
             GridRel.DataBind()
 
