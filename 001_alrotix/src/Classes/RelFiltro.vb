@@ -100,10 +100,10 @@ Public Class RelFiltro
     ''' 24/03.
     ''' </summary>
     Public Shared Function geraDataFinal(ByVal dtInicial As String, ByVal dtType As String) As String
-        Dim dateNow As DateTime = Convert.ToDateTime(dtInicial)
-        Dim year As Integer = dateNow.Year
-        Dim month As Integer = dateNow.Month
-        Dim day As Integer = dateNow.Day
+        Dim dataInicial As DateTime = Convert.ToDateTime(dtInicial)
+        Dim year As Integer = dataInicial.Year
+        Dim month As Integer = dataInicial.Month
+        Dim day As Integer = dataInicial.Day
         Dim cont_day As Integer
         If (dtType = "mes") Then
             ' Crosses into the next year. A September start gives 9 + 5 - 12 = 2, which is
