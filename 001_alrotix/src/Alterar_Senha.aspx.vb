@@ -177,7 +177,7 @@ Public Class Alterar_Senha
 
     Protected Sub lnk_home_Click(sender As Object, e As EventArgs)
 
-        Response.Redirect("Monitor.aspx?operadorID1=" & HiddenFieldidUser.Value.ToString())
+        Response.Redirect("Monitor.aspx?operadorID1=" & HiddenFieldidUser.Value)
 
     End Sub
 

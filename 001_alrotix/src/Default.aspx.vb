@@ -3,10 +3,10 @@ Partial Public Class [Default]
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If Request.QueryString("operadorID1") Is Nothing OrElse Request.QueryString("operadorID1").ToString.Trim = "" Then
+        If Request.QueryString("operadorID1") Is Nothing OrElse Request.QueryString("operadorID1").Trim = "" Then
             Response.Redirect("~/login.aspx")
         Else
-            Session("operadorID1") = Request.QueryString("operadorID1").ToString.Trim
+            Session("operadorID1") = Request.QueryString("operadorID1").Trim
             Response.Redirect("monitor.aspx")
         End If
 

@@ -1297,7 +1297,7 @@ Public Class ocorrencia
             .Parameters.Add("@ReferenciaDS", SqlDbType.VarChar).Value = pref_Solic
             .Parameters.Add("@EstadoID", SqlDbType.VarChar).Value = estadoID_Solic
             .Parameters.Add("@MunicipioID", SqlDbType.Int).Value = Convert.ToInt32(municipioID_Solic)
-            .Parameters.Add("@OperadorID", SqlDbType.Int).Value = Convert.ToInt32(usuarioID)
+            .Parameters.Add("@OperadorID", SqlDbType.Int).Value = usuarioID
             .Parameters.Add("@RegistroDT", SqlDbType.DateTime).Value = DtReg
 
             .Parameters.Add("@telefoneDDD", SqlDbType.VarChar).Value = telefoneDDD

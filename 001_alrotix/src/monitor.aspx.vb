@@ -104,7 +104,7 @@ Partial Public Class monitor
     ''' </summary>
     Protected Sub BtPosOco_Click(sender As Object, e As EventArgs)
         Dim p As String = Session("OperadorID1").ToString()
-        Response.Redirect("MntPosicaoOcorrencia.aspx?OperadorID1=" + CType(lbl_operador.Text, String) + "&id=" + DateTime.Now.ToString)
+        Response.Redirect("MntPosicaoOcorrencia.aspx?OperadorID1=" + lbl_operador.Text + "&id=" + DateTime.Now.ToString)
     End Sub
 
     ''' <summary>

@@ -242,7 +242,7 @@ Public Class relatorio
         If rdr.HasRows Then
             rdr.Read()
             ' Only the first row's first column is used, even if several rows match.
-            str = rdr.Item(Integer.Parse("0")).ToString()
+            str = rdr.Item(0).ToString()
         End If
 
         rdr.Close()
@@ -274,7 +274,7 @@ Public Class relatorio
 
         If rdr.HasRows Then
             rdr.Read()
-            str = rdr.Item(Integer.Parse("0")).ToString()
+            str = rdr.Item(0).ToString()
         End If
 
         rdr.Close()

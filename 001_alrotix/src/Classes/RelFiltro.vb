@@ -285,7 +285,6 @@ Public Class RelFiltro
     Friend Shared Function CarregaOperadores(ByVal perfilTP As Integer, ByVal municipiosIn As String, ByVal DtInicio As DateTime, ByVal DtFinal As DateTime) As DataTable
 
         Dim CnDados As SqlConnection
-        Dim _perfilTP As Integer = perfilTP
         Dim sSQLtemp As String = ""
         Dim sSQL As String
         Dim cmdPesquisa As SqlCommand
@@ -293,7 +292,7 @@ Public Class RelFiltro
         Dim aDados As DataTable
 
         ' The IN list is always built from these fixed literals, never from caller text.
-        Select Case _perfilTP
+        Select Case perfilTP
             Case 1
                 sSQLtemp = " 'TARM' "
             Case 2

@@ -451,12 +451,12 @@ Public Class Relatorio
     Friend Shared Function DiasMesInSelect(ByVal DtInicial As Date, ByVal DtFinal As Date) As String
         ' Builds the count columns plus TOTAL from OCORRENCIAFINALDT. Up to 30 days gives one
         ' column per day, up to 365 one per month, and longer periods one per year.
-        Dim diaInicial As Integer = Convert.ToInt32(DtInicial.Day)
-        Dim diaFinal As Integer = Convert.ToInt32(DtFinal.Day)
-        Dim mesInicial As Integer = Convert.ToInt32(DtInicial.Month)
-        Dim mesFinal As Integer = Convert.ToInt32(DtFinal.Month)
-        Dim anoInicial As Integer = Convert.ToInt32(DtInicial.Year)
-        Dim anoFinal As Integer = Convert.ToInt32(DtFinal.Year)
+        Dim diaInicial As Integer = DtInicial.Day
+        Dim diaFinal As Integer = DtFinal.Day
+        Dim mesInicial As Integer = DtInicial.Month
+        Dim mesFinal As Integer = DtFinal.Month
+        Dim anoInicial As Integer = DtInicial.Year
+        Dim anoFinal As Integer = DtFinal.Year
         ' Days in the start month, e.g. 29 for February 2024. The first loop runs up to it when
         ' the period crosses into the next month.
         Dim UltimoDiadoMesInicial As Integer = Date.DaysInMonth(DtInicial.Year, DtInicial.Month)
@@ -473,11 +473,11 @@ Public Class Relatorio
                     ' Example: 20/01 to 05/02 (16 days) gives columns '20/1' … '31/1', then '1/2'
                     ' … '5/2'.
                     instring = instring & " SUM(CASE WHEN DATEPART(DAY, OCORRENCIAFINALDT) = " & I & "  THEN 1 ELSE 0 END) '" & I & "/" &
-                               Convert.ToInt32(DtInicial.Month) & "', "
+                               DtInicial.Month & "', "
                 Next
                 For I = 1 To diaFinal
                     instring = instring & " SUM(CASE WHEN DATEPART(DAY, OCORRENCIAFINALDT) = " & I & "  THEN 1 ELSE 0 END) '" & I & "/" &
-                               Convert.ToInt32(DtFinal.Month) & "', "
+                               DtFinal.Month & "', "
                 Next
                 ' The first loop ends each term with ' + ' and the second starts each with ' + ',
                 ' so the joint reads 'x +  + y'. T-SQL takes the second plus as unary, so TOTAL
@@ -991,7 +991,7 @@ Public Class Relatorio
     Friend Shared Function DiasEntreDatas(ByVal dataInicio As Date, ByVal dataFinal As Date) As Integer
         ' Abs makes the order of the dates irrelevant, and TimeSpan.Days drops a partial day, e.g.
         ' 20/01 00:00 to 05/02 12:00 gives 16.
-        Return Math.Abs((Convert.ToDateTime(dataInicio) - Convert.ToDateTime(dataFinal)).Days)
+        Return Math.Abs((dataInicio - dataFinal).Days)
     End Function
 
     Friend Shared Function TempoRespostaOcorrencia(ByVal qtMunicipio As Integer, ByVal DtInicial As Date, ByVal DtFinal As Date, ByVal municipiosIN As String, ByVal ocoSufix As String) As DataTable
