@@ -217,8 +217,6 @@ Public Class R10Motivo
         lb_aviso.Visible = False
 
         'municipio
-        getMunicipios()
-
         Dim municipios As String = getMunicipios()
 
         Dim DtInicio As DateTime

@@ -25,8 +25,6 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
         tbGrid.Clear()
         lb_aviso.Visible = False
 
-        Dim perfil As String = dd_perfil.SelectedValue.ToString()
-
         'define as datas de inicio e fim
         Dim dtInicio As String
         Dim dtFinal As Date
@@ -91,8 +89,6 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
 
         tbGrid.Clear()
         lb_aviso.Visible = False
-
-        Dim perfil As String = dd_perfil.SelectedValue.ToString()
 
         tbGrid = Classes.Relatorio.UsuarioLogs(Convert.ToDateTime(dtInicio), Convert.ToDateTime(dtFinal), dd_perfil.SelectedValue)     ' carrega o grid do relatório
 

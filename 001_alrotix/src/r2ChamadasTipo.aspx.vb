@@ -27,7 +27,6 @@ Public Class R2ChamadasTipo
             ' Each pass moves whatever is currently the first selected item and removes it, so the
             ' loop runs once per selected index and moves them all.
             For Each chosenIndx As Integer In box_municipio.GetSelectedIndices
-                Dim chosen As Integer = chosenIndx
                 Dim valor As String = box_municipio.SelectedValue
                 Dim nome As String = box_municipio.SelectedItem.ToString
                 box_municipio_selecionado.Items.Add(New ListItem(nome, valor))
