@@ -71,12 +71,12 @@ Public Class ocorrencia
             eventoRadioGrauRisco1 = descEvento = EventosTempo.RADIO_CAPTURA
             eventoRadioGrauRisco2 = eventoMedicoDeCaptura Or eventoRadioGrauRisco1
 
-            eventoIsEquipe = isEquipe = 1
+            eventoIsEquipe = isEquipe = ocorrencia.isEquipe.SIM
             eventoIsEquipe = eventoRadioGrauRisco2 Or eventoIsEquipe
 
             If eventoIsEquipe Then
 
-                If Not descEvento = EventosTempo.MEDICO_CAPTURA And descEvento <> 5 And Not isMedico(codUsuario) Then
+                If Not descEvento = EventosTempo.MEDICO_CAPTURA And descEvento <> EventosTempo.RADIO_CAPTURA And Not isMedico(codUsuario) Then
 
                     InsereTempoRespostaComItens(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 
@@ -92,7 +92,7 @@ Public Class ocorrencia
 
                     InsereTempoRespostaComItens(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 
-                ElseIf isEquipe = 1 Then
+                ElseIf isEquipe = ocorrencia.isEquipe.SIM Then
 
                     InsereTempoRespostaComItens(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 
@@ -100,33 +100,33 @@ Public Class ocorrencia
 
             End If
 
-        ElseIf typeEventStartEnd = 1 Or typeEventStartEnd = 2 Then
+        ElseIf typeEventStartEnd = ocorrencia.typeEventStartEnd.FINALIZAR Or typeEventStartEnd = ocorrencia.typeEventStartEnd.CONCLUIR Then
 
-            If descEvento = 2 And tempoRespostaReturnEventoFim(numeroOcorrencia, ocorrencia.EventosTempo.ENVIADO_FILA) = False Then
-
-                UpdateregistraTempoResposta(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
-
-            End If
-
-            If descEvento = 4 Or descEvento = 0 Then
+            If descEvento = EventosTempo.ENVIADO_FILA And tempoRespostaReturnEventoFim(numeroOcorrencia, ocorrencia.EventosTempo.ENVIADO_FILA) = False Then
 
                 UpdateregistraTempoResposta(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 
             End If
 
-            If descEvento = 6 And tempoRespostaReturnEventoInicio(numeroOcorrencia, ocorrencia.EventosTempo.RADIO_CAPTURA) = True Then
+            If descEvento = EventosTempo.MEDICO_DECISAO Or descEvento = EventosTempo.NULO Then
 
                 UpdateregistraTempoResposta(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 
             End If
 
-            If isEquipe = 1 Then
+            If descEvento = EventosTempo.RADIO_ENVIA_RECURSO And tempoRespostaReturnEventoInicio(numeroOcorrencia, ocorrencia.EventosTempo.RADIO_CAPTURA) = True Then
 
                 UpdateregistraTempoResposta(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 
             End If
 
-            If descEvento = 12 Then
+            If isEquipe = ocorrencia.isEquipe.SIM Then
+
+                UpdateregistraTempoResposta(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
+
+            End If
+
+            If descEvento = EventosTempo.TROTE Then
 
                 UpdateregistraTempoRespostaTrote(numeroOcorrencia, codUsuario, descEvento, dtEvento, isEquipe, typeEventStartEnd)
 

@@ -548,7 +548,7 @@ Public Class frm_Avaliacao_Estruturada
         ' session is still cleared and the page redirects without the closing update.
         Dim Pendencia As String = encerramento_validacao.Encerramento(Session("OcorrenciaID"), ViewState("ProfissionalTP"))
 
-        If Pendencia = 0 Then
+        If Pendencia = encerramento_validacao.ErroEncerramento.ZERO_ERRO Then
             ' The status update comes first. The incident's phone data is then read with Rows(0),
             ' which assumes Seleciona_Info_Ocorrencia returns a row.
             ocorrencia.Atualiza_PosicaoOcorrencia(Session("OcorrenciaID"), Session("OperadorID1"), "", 0, 91, "Encerramento")
@@ -559,32 +559,31 @@ Public Class frm_Avaliacao_Estruturada
             dr.Clear()
 
             Bloqueio = False
-            ocorrencia.registraTempoResposta(Session("ocorrenciaID").ToString, Session("operadorID1").ToString, 0, DateTime.Now, 0, 2)
+            ocorrencia.registraTempoResposta(Session("ocorrenciaID").ToString, Session("operadorID1").ToString, ocorrencia.EventosTempo.NULO, DateTime.Now, ocorrencia.isEquipe.NAO, ocorrencia.typeEventStartEnd.CONCLUIR)
         Else
 
 
-            If Pendencia = 1 Then
+            If Pendencia = encerramento_validacao.ErroEncerramento.ENVIO_PENDENTE Then
                 strMSG = "ENVIO DE VEÍCULO PENDENTE. - ENCERRAMENTO NÃO EFETUADO."
                 ' The message is placed inside a single-quoted JavaScript string, so message texts
                 ' must not contain an apostrophe.
                 ScriptManager.RegisterClientScriptBlock(Me.Page, Me.Page.GetType(), "mensagem", "alert('" + strMSG + "');i=0;this.disabled='false';", True)
                 Bloqueio = True
 
-            ElseIf Pendencia = 2 Then
+            ElseIf Pendencia = encerramento_validacao.ErroEncerramento.VEICULO_VINCULADO Then
 
                 strMSG = "VEÍCULO ENVIADO PERMANECE VINCULADO À OCORRÊNCIA. - ENCERRAMENTO NÃO EFETUADO."
                 ScriptManager.RegisterClientScriptBlock(Me.Page, Me.Page.GetType(), "mensagem", "alert('" + strMSG + "');i=0;this.disabled='false';", True)
                 Bloqueio = True
 
-            ElseIf Pendencia = 3 Then
+            ElseIf Pendencia = encerramento_validacao.ErroEncerramento.CONCLUSAO_PENDENTE Then
 
                 strMSG = "DESCISÃO TÉCNICA NÃO FINALIZADA."
 
                 ScriptManager.RegisterClientScriptBlock(Me.Page, Me.Page.GetType(), "mensagem", "alert('" + strMSG + "');i=0;this.disabled='false';", True)
 
                 Bloqueio = True
-                Bloqueio = True
-            ElseIf Pendencia = 4 Then
+            ElseIf Pendencia = encerramento_validacao.ErroEncerramento.OPERADOR_NAO_MEDICO Then
 
 
                 strMSG = "A OCORRÊNCIA SO PODE SER ENCERRADA POR UM PROFISSIONAL MÉDICO"
@@ -592,7 +591,7 @@ Public Class frm_Avaliacao_Estruturada
                 ScriptManager.RegisterClientScriptBlock(Me.Page, Me.Page.GetType(), "mensagem", "alert('" + strMSG + "');i=0;this.disabled='false';", True)
 
                 Bloqueio = True
-            ElseIf Pendencia = 5 Then
+            ElseIf Pendencia = encerramento_validacao.ErroEncerramento.TIPO_MOTIVO_PENDENTE Then
 
 
                 strMSG = "OBRIGATÓRIO INFORMAR TIPO E MOTIVO DA OCORRÊNCIA"
