@@ -2,7 +2,7 @@
 -- alrotix.sql: the application's main database (connection string SQLConnectionString,
 -- Initial Catalog alrotix), in SQL Server's dialect (T-SQL).
 --
--- Holds every table and column that the code of the first commit uses (001_alrotix/src,
+-- Holds every table and column that the code uses (001_alrotix/src,
 -- including Classes/, and 003_gravador/src), the columns and rows that Estrutura.vb's update
 -- routines would add (so that on this database they change nothing), the five stored
 -- procedures of relatorio.aspx.vb, and the system rows the code reads. No sample occurrences.

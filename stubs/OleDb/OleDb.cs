@@ -113,8 +113,7 @@ public sealed class OleDbCommand
     /// </summary>
     internal SqlCommand CreateSqlCommand(SqlConnection connection)
     {
-        int count;
-        string text = ReplaceMarkers(CommandText ?? string.Empty, out count);
+        string text = ReplaceMarkers(CommandText ?? string.Empty, out _);
         var cmd = new SqlCommand(text, connection);
         for (int i = 0; i < _parameters.Count; i++)
             cmd.Parameters.AddWithValue("@p" + (i + 1), _parameters[i].Value ?? DBNull.Value);

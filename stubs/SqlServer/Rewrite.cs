@@ -25,9 +25,9 @@ public sealed class Rewritten
     public Dictionary<string, string> SelectNames = new();    // lower → as written in a select list
     public Dictionary<string, string> TokenNames = new();     // lower → as written anywhere
     public List<(string lname, string name)> Declared = new(); // names a DDL statement declares
-    public string IdentityTable;
+    public string IdentityTable;                              // INSERT naming the identity column
     public string DeclTable;                                  // table whose columns a DDL statement declares
-    public string CatalogView;                                // 'information_schema' or 'sys' when the statement reads one                              // INSERT naming the identity column
+    public string CatalogView;                                // 'information_schema' or 'sys' when the statement reads one
 }
 
 public static class Rewrite
@@ -210,11 +210,10 @@ public static class Rewrite
         return j;
     }
 
-    static string CastTarget(List<Tok> t, int i, int end)
+    static string CastTarget(List<Tok> t, int i)
     {
         ReadType(t, i, out var name, out var args);
-        var pg = PgType(name, args, false);
-        return pg.StartsWith("varchar(") ? pg : pg;
+        return PgType(name, args, false);
     }
 
     // ---------------------------------------------------------------- statement
@@ -349,7 +348,7 @@ public static class Rewrite
                             else if (d == 1 && t[k].Is("AS")) asAt = k;
                         }
                         if (asAt < 0) break;
-                        var ty = CastTarget(t, asAt + 1, close);
+                        var ty = CastTarget(t, asAt + 1);
                         t.RemoveRange(asAt + 1, close - asAt - 1);
                         t.Insert(asAt + 1, Raw(ty.StartsWith("varchar(") ? ty + ") AS citext" : ty));
                         if (ty.StartsWith("varchar(")) t.Insert(i + 2, Raw("CAST("));

@@ -185,7 +185,7 @@ public sealed class Session : IDisposable
                 case PredicateSetStatement ps when ps.Options.HasFlag(SetOptions.NoCount):
                     noCount = ps.IsOn; return true;
                 case SetIdentityInsertStatement sii:
-                    if (!sii.IsOn) SyncIdentity(Rewrite.Emit(Names(Text(sii.Table, text))));
+                    if (!sii.IsOn) SyncIdentity(Rewrite.Emit(Rewrite.Tokenize(Text(sii.Table, text))));
                     return true;
                 case SetOnOffStatement: case SetCommandStatement: case SetTransactionIsolationLevelStatement: case SetRowCountStatement: return true;
                 case UseStatement us: Use(us.DatabaseName.Value); tw.EnvChange(1, us.DatabaseName.Value, db); return true;
@@ -226,8 +226,6 @@ public sealed class Session : IDisposable
 
     // errors after which SQL Server goes on with the next statement of the batch
     static bool StatementLevel(int n) => n is 2627 or 2601 or 547 or 515 or 512 or 8134 or 8152 or 2714 or 1913 or 1911 or 7999 or 50000 or 3701;
-
-    List<Tok> Names(string sql) => Rewrite.Tokenize(sql);
 
     Tok Subst(Tok t, Scope scope, Func<string> empty = null)
     {
