@@ -159,9 +159,7 @@ Public Class int_drarovan_gravador
         command.CommandText = ("SELECT top 1 origemDTHR FROM PosicaoOcorrencias WHERE OCORRENCIAID = @OcorrenciaID")
         AddParametro(command, "@OcorrenciaID", OcorrenciaID)
 
-        Dim dt As DataTable = ExecuteReader(command)
-        Busca_DTHR_OCO = dt
-        Return Busca_DTHR_OCO
+        Return ExecuteReader(command)
     End Function
     Public Shared Function Busca_Operador_Nome(ByVal operadorID As String) As DataTable
         Dim command As DbCommand
@@ -169,9 +167,7 @@ Public Class int_drarovan_gravador
         command.CommandText = ("SELECT OperadorNM, ProfisionalTP FROM OperadoresDados WHERE OperadorID = @OperadorID")
         AddParametro(command, "@OperadorID", operadorID)
 
-        Dim dt As DataTable = ExecuteReader(command)
-        Busca_Operador_Nome = dt
-        Return Busca_Operador_Nome
+        Return ExecuteReader(command)
     End Function
     Public Shared Function Busca_Info_OCO(ByVal OcorrenciaID As String) As DataTable
         Dim command As DbCommand
@@ -180,9 +176,7 @@ Public Class int_drarovan_gravador
         command.CommandText = ("SELECT LTP.LigacaoTPDS, IBGE.Municipio FROM OCORRENCIA oco (nolock) inner join LigacaoTP LTP (nolock) on LTP.LigacaoTPID =  oco.LigacaoTPID inner join TBS_Municipios_IBGE IBGE on IBGE.Cod_Municipio = oco.MunicipioID   WHERE OCORRENCIAID = @OcorrenciaID")
         AddParametro(command, "@OcorrenciaID", OcorrenciaID)
 
-        Dim dt As DataTable = ExecuteReader(command)
-        Busca_Info_OCO = dt
-        Return Busca_Info_OCO
+        Return ExecuteReader(command)
     End Function
     ''' <summary>
     ''' Reads the facility code stored under the key CODIGO-CNES. Callers read Rows(0), so the key
@@ -193,9 +187,7 @@ Public Class int_drarovan_gravador
         command = CreateCommand()
         command.CommandText = ("SELECT Valor FROM ParametrosSistema WHERE chave = 'CODIGO-CNES'")
 
-        Dim dt As DataTable = ExecuteReader(command)
-        Busca_Codigo_CNES = dt
-        Return Busca_Codigo_CNES
+        Return ExecuteReader(command)
     End Function
     Public Shared Function Busca_DTHR_Etapa(ByVal Str_ocorrenciaID As String) As DataTable
         Dim command As DbCommand
@@ -203,9 +195,7 @@ Public Class int_drarovan_gravador
         command.CommandText = ("SELECT top 1 origemDTHR FROM PosicaoOcorrencias WHERE ocorrenciaID = @OcorrenciaID and destinodthr is not null and leituradthr is not null order by origemdthr desc")
         AddParametro(command, "@OcorrenciaID", Str_ocorrenciaID)
 
-        Dim dt As DataTable = ExecuteReader(command)
-        Busca_DTHR_Etapa = dt
-        Return Busca_DTHR_Etapa
+        Return ExecuteReader(command)
     End Function
     ''' <summary>
     ''' Unlike Busca_DTHR_Etapa, this takes the latest row whether or not it has destination and
@@ -217,8 +207,6 @@ Public Class int_drarovan_gravador
         command.CommandText = ("SELECT top 1 origemDTHR FROM PosicaoOcorrencias WHERE ocorrenciaID = @OcorrenciaID order by origemdthr desc")
         AddParametro(command, "@OcorrenciaID", Str_ocorrenciaID)
 
-        Dim dt As DataTable = ExecuteReader(command)
-        Busca_DTHR_Etapa_Abertura = dt
-        Return Busca_DTHR_Etapa_Abertura
+        Return ExecuteReader(command)
     End Function
 End Class
