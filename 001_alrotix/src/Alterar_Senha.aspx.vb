@@ -64,10 +64,10 @@ Public Class Alterar_Senha
     Protected Function logoff(usuarioID As String) As Boolean
         Dim resultado = False
         Dim linkR = ConfigurationManager.ConnectionStrings("SQLConnectionString").ToString
-        Dim conR = New SqlClient.SqlConnection(linkR)
+        Using conR As New SqlClient.SqlConnection(linkR)
         Session("OperadorID1") = Nothing
         Dim sqlstring As String = " UPDATE OPERADORESDADOS SET LOGADO = 0, OPERADOR_RAMAL=NULL WHERE OPERADORID = @USUARIOID  DELETE FROM OPERADORESLOGADOS WHERE OPERADORID =  @USUARIOID  UPDATE  OPERADORESLOGS SET LOGSAIDT = @DATAPARAM  WHERE  MOVIMENTACAODTHR =(SELECT  TOP 1 MOVIMENTACAODTHR FROM OPERADORESLOGS WHERE OPERADORID = @USUARIOID ORDER BY MOVIMENTACAODTHR DESC) "
-        Dim sqlupClass As New SqlCommand(sqlstring, conR) With {.CommandType = CommandType.Text}
+        Using sqlupClass As New SqlCommand(sqlstring, conR) With {.CommandType = CommandType.Text}
         Dim data_executa = DateTime.Now
         sqlupClass.Parameters.Add(New SqlParameter("@USUARIOID", usuarioID))
         sqlupClass.Parameters.Add(New SqlParameter("@DATAPARAM", data_executa))
@@ -76,6 +76,8 @@ Public Class Alterar_Senha
         If numero = 1 Then
             resultado = True
         End If
+        End Using
+        End Using
 
         Return resultado
 
