@@ -55,7 +55,7 @@ Public Class CancelaVeiculo
                     lb_telefone.Text = dr.Rows(0).Item("Telefone").ToString
                     GridVeiculos.DataSource = dr
                     GridVeiculos.DataBind()
-                Catch ex As Exception
+                Catch ex As IndexOutOfRangeException
                     div_conteudo.Visible = False
                     div_aviso.Visible = True
                     div_aviso.Attributes("class") = "col-sm-12 text-center label-warning"
