@@ -55,6 +55,7 @@ Public Class Configura
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
 
         Return aDados
     End Function
@@ -124,6 +125,7 @@ Public Class Configura
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
 
         Return aDados.Rows(0).Item("co_uf_ibge").ToString
     End Function
