@@ -57,6 +57,7 @@ Public Class RelFiltro
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
         Return aDados
     End Function
 
@@ -162,11 +163,15 @@ Public Class RelFiltro
         cmdPesquisa = New SqlCommand(sSQL, CnDados)
         cmdPesquisa.CommandType = CommandType.Text
 
-        cDados = cmdPesquisa.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            cDados = cmdPesquisa.ExecuteReader(CommandBehavior.CloseConnection)
 
-        If cDados.HasRows = True Then
-            aDados.Load(cDados)
-        End If
+            If cDados.HasRows = True Then
+                aDados.Load(cDados)
+            End If
+        Finally
+            CnDados.Close()
+        End Try
         Return aDados
     End Function
 
@@ -214,6 +219,7 @@ Public Class RelFiltro
         If cDados.HasRows = True Then
             dtDados.Load(cDados)
         End If
+        cDados.Close()
         Return dtDados
 
     End Function
@@ -275,6 +281,7 @@ Public Class RelFiltro
             aDados.Load(cDados)
 
         End If
+        cDados.Close()
 
         Return aDados
     End Function
@@ -335,6 +342,7 @@ Public Class RelFiltro
             aDados.Load(cDados)
 
         End If
+        cDados.Close()
 
         Return aDados
     End Function
@@ -367,6 +375,7 @@ Public Class RelFiltro
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
         Return aDados
     End Function
 
@@ -396,6 +405,7 @@ Public Class RelFiltro
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
         Return aDados
     End Function
 
@@ -562,6 +572,7 @@ Public Class RelFiltro
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
 
         Return aDados
     End Function
