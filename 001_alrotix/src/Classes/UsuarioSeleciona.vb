@@ -32,6 +32,7 @@ Public Class UsuarioSeleciona
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
         Return aDados
     End Function
 
@@ -49,6 +50,7 @@ Public Class UsuarioSeleciona
         sSQL = "SELECT OperadoresDados.OperadorApelido" & _
                 " FROM OperadoresDados (nolock) WHERE OperadoresDados.OperadorID= @usuarioId"
         CnDados = Conexao.AbreConexao
+        Try
         cmdPesquisa = New SqlCommand(sSQL, CnDados)
         cmdPesquisa.CommandType = CommandType.Text
         cmdPesquisa.Parameters.Add("@usuarioId", SqlDbType.Int)
@@ -61,6 +63,9 @@ Public Class UsuarioSeleciona
             aDados.Load(cDados)
         End If
         Return aDados
+        Finally
+            CnDados.Close()
+        End Try
     End Function
 End Class
 End Namespace
