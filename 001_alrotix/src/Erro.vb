@@ -16,7 +16,7 @@ Public Class Erro
 
         Dim DtErro As String = Format(Now, "dd/MM/yyyy HH:mm:ss")
         ' True opens the file in append mode and creates it if it is absent.
-        Dim CurrentWriter As StreamWriter = New StreamWriter(PathLog & "LOG_ERRO_" & FileName & HttpContext.Current.Session("OperadorID1") & ".txt", True)
+        Dim CurrentWriter As StreamWriter = New StreamWriter(PathLog & "LOG_ERRO_" & FileName & Path.GetFileName(Convert.ToString(HttpContext.Current.Session("OperadorID1"))) & ".txt", True)
 
         CurrentWriter.Write("Data/Hora    : ")
         CurrentWriter.Write(DtErro & vbNewLine)
