@@ -365,7 +365,7 @@ Public Class Estrutura
         cmd.CommandType = CommandType.Text
 
         Try
-            cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            cmd.ExecuteReader(CommandBehavior.CloseConnection).Close()
 
             Return True
         Catch ex As Exception
@@ -392,6 +392,8 @@ Public Class Estrutura
             s.AppendLine(" with (drop_existing = on); ")
 
 
+            sqlCon.Close()
+            sqlCon.Dispose()
             sqlCon = Conexao.AbreConexao()
             Dim cmd_ As New SqlClient.SqlCommand(s.ToString(), sqlCon)
             cmd_.CommandType = CommandType.Text
