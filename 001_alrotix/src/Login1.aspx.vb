@@ -132,6 +132,7 @@ Public Class Login1
                     dr.Load(qrCels)
                     If dr.Rows.Count > 0 Then lbl_Esta_TempoResposta.Text = IIf(IsDBNull(dr.Rows(0).Item("TEMPO")), "0000", dr.Rows(0).Item("TEMPO"))
                 End If
+                qrCels.Close()
 
 
                 dr.Clear()
@@ -141,6 +142,7 @@ Public Class Login1
                     dr.Load(qrCels)
                     If dr.Rows.Count > 0 Then lbl_Estat_Tempo_TARM.Text = IIf(IsDBNull(dr.Rows(0).Item("TEMPO")), "0000", dr.Rows(0).Item("TEMPO"))
                 End If
+                qrCels.Close()
 
                 dr.Clear()
 
@@ -149,6 +151,7 @@ Public Class Login1
                     dr.Load(qrCels)
                     If dr.Rows.Count > 0 Then lbl_Estat_Tempo_MR.Text = IIf(IsDBNull(dr.Rows(0).Item("TEMPO")), "0000", dr.Rows(0).Item("TEMPO"))
                 End If
+                qrCels.Close()
 
                 dr.Clear()
             Catch ex As Exception
