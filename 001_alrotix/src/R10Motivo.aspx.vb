@@ -246,6 +246,8 @@ Public Class R10Motivo
         Dim sDataFinal As String = tx_dtFinal.Text.ToString.Trim
 
         Dim municipios As String = getMunicipios()
+        Dim dtValidaInicio As DateTime
+        Dim dtValidaFinal As DateTime
 
         tx_dtInicial.CssClass = "form-control input-sm"
         tx_dtFinal.CssClass = "form-control input-sm"
@@ -273,7 +275,13 @@ Public Class R10Motivo
                 tx_dtFinal.CssClass += " alert-danger"
                 Exit Sub
             End If
-        ElseIf (Convert.ToDateTime(sDataInicio) > Convert.ToDateTime(sDataFinal)) Then
+        ElseIf Not DateTime.TryParse(sDataInicio, dtValidaInicio) OrElse Not DateTime.TryParse(sDataFinal, dtValidaFinal) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass += " alert-danger"
+            tx_dtFinal.CssClass += " alert-danger"
+            Exit Sub
+        ElseIf dtValidaInicio > dtValidaFinal Then
             lb_aviso.Text = "Inconsistência na seleção das datas"
             lb_aviso.Visible = True
             tx_dtInicial.CssClass += " alert-danger"
@@ -311,10 +319,10 @@ Public Class R10Motivo
                     GridRel.Rows(count).CssClass = "negrito"
                 End If
             End If
-            GridExcel.DataSource = tbGrid
-            GridExcel.DataBind()
 
         End If
+        GridExcel.DataSource = tbGrid
+        GridExcel.DataBind()
     End Sub
 
     Protected Sub GridRel_PageIndexChanging(sender As Object, e As GridViewPageEventArgs)
@@ -419,15 +427,16 @@ Public Class R10Motivo
             Try
                 DtInicio = Convert.ToDateTime(tx_dtInicial.Text.ToString & " 0:0:0")
                 DtFinal = Convert.ToDateTime(tx_dtFinal.Text.ToString & " 23:59:59")
-
-                CarregaBoxes(DtInicio, DtFinal)
             Catch
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass += " alert-danger"
                 tx_dtFinal.CssClass += " alert-danger"
                 lb_aviso.Visible = True
                 bt_pesquisar.Enabled = False
+                Exit Sub
             End Try
+
+            CarregaBoxes(DtInicio, DtFinal)
 
         End If
 

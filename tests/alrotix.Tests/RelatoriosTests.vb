@@ -325,6 +325,9 @@ Public Class RelatoriosTests
         Assert.Equal("2", linha(mes))
         Assert.Equal("2", linha.Last)
         TotalEmNegrito(nav.Html, 2)
+
+        nav.Clica("bt_pesquisar", Navegador.Campos("tx_dtInicial", "31/02/" & ano, "tx_dtFinal", "01/03/" & ano))
+        Assert.Contains("Data Inválida", nav.Texto)
     End Sub
 
 End Class
