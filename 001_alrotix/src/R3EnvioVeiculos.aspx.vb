@@ -229,7 +229,7 @@ Public Class R3EnvioVeiculos
         If dtInicio = "" And dtFinal = "" Then
             Dim ano As String = String.Format("{0:yyyy}", DateTime.Now)
             dtInicio = "01/01/" + ano
-            dtFinal = "31/12/" + ano
+            dtFinal = "31/12/" + ano + " 23:59:59"
 
         ElseIf dtInicio <> "" And dtFinal <> "" Then
             dtInicio = dtInicio + " 0:0:0"
@@ -279,11 +279,10 @@ Public Class R3EnvioVeiculos
                     Dim row As GridViewRow = GridRel.Rows(GridRel.Rows.Count - 1)
                     row.CssClass = "negrito"
                 End If
-
-
-                GridExcel.DataSource = tbGrid
-                GridExcel.DataBind()
             End If
+
+            GridExcel.DataSource = tbGrid
+            GridExcel.DataBind()
         End If
 
     End Sub
@@ -339,7 +338,7 @@ Public Class R3EnvioVeiculos
             box_unidadeMovel.DataSource = RelFiltro.CarregaVeiculos(dd_unidadeMovel.SelectedValue, getMunicipios, DtInicioPadrao, DtFinalPadrao)
         ElseIf tx_dtInicial.Text = "" Or tx_dtFinal.Text = "" Then
             If tx_dtInicial.Text = "" Then
-                Dim dtFinal As DateTime = Convert.ToDateTime(tx_dtFinal.Text.ToString)
+                Dim dtFinal As DateTime = Convert.ToDateTime(tx_dtFinal.Text.ToString & " 23:59:59")
                 box_unidadeMovel.DataSource = RelFiltro.CarregaVeiculos(dd_unidadeMovel.SelectedValue, getMunicipios, DtInicioPadrao, dtFinal)
             Else
                 Dim dtInicio As DateTime = Convert.ToDateTime(tx_dtInicial.Text.ToString)
@@ -347,7 +346,7 @@ Public Class R3EnvioVeiculos
             End If
         Else
             Dim dtInicio As DateTime = Convert.ToDateTime(tx_dtInicial.Text.ToString)
-            Dim dtFinal As DateTime = Convert.ToDateTime(tx_dtFinal.Text.ToString)
+            Dim dtFinal As DateTime = Convert.ToDateTime(tx_dtFinal.Text.ToString & " 23:59:59")
             box_unidadeMovel.DataSource = RelFiltro.CarregaVeiculos(dd_unidadeMovel.SelectedValue, getMunicipios, dtInicio, dtFinal)
         End If
         box_unidadeMovel.DataBind()
