@@ -52,8 +52,9 @@ Public Class R7TempoRespostaDetalhado
         End If
 
         ' The end date is derived from the start date and the chosen interval. The text typed in
-        ' tx_dtFinal is not used here.
-        DtFinal = Classes.RelFiltro.geraDataFinal(DtInicio, intervalo)
+        ' tx_dtFinal is not used here. An unreadable start date is kept as it is, for the check
+        ' below to report.
+        DtFinal = If(IsDate(DtInicio), Classes.RelFiltro.geraDataFinal(DtInicio, intervalo), DtInicio)
 
         tx_dtInicial.CssClass = "form-control input-sm"
         tx_dtFinal.CssClass = "form-control input-sm"
@@ -72,9 +73,16 @@ Public Class R7TempoRespostaDetalhado
             End If
         End If
 
-        ' Parsing follows the server culture and is not wrapped in a Try, so input it cannot read
-        ' raises an exception.
-        If Convert.ToDateTime(DtInicio) > Convert.ToDateTime(DtFinal) Then
+        ' Parsing follows the server culture; input it cannot read shows "Data Inválida".
+        Dim dataIni As DateTime
+        Dim dataFim As DateTime
+        If Not DateTime.TryParse(DtInicio, dataIni) OrElse Not DateTime.TryParse(DtFinal, dataFim) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass += " alert-danger"
+            Exit Sub
+        End If
+        If dataIni > dataFim Then
             lb_aviso.Text = "Inconsistência na seleção das datas"
             lb_aviso.Visible = True
             tx_dtInicial.CssClass += " alert-danger"
@@ -103,11 +111,10 @@ Public Class R7TempoRespostaDetalhado
                 ElseIf GridRel.PageIndex = GridRel.PageCount - 1 Then
                     i = GridRel.Rows.Count - 1
                 End If
-                ' Rebound only when results exist, so an empty search leaves the previous export
-                ' data in place.
-                GridExcel.DataSource = tbGrid
-                GridExcel.DataBind()
             End If
+            ' Rebound on every search, so the export matches the current results.
+            GridExcel.DataSource = tbGrid
+            GridExcel.DataBind()
         End If
 
     End Sub
