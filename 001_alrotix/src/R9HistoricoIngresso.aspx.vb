@@ -52,9 +52,9 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
         If dtInicio.Length < 1 Then
             dtInicio = Today.ToString
         Else
-            ' The range starts one second after midnight, so entries stamped exactly 0:00:00 fall
-            ' outside it.
-            dtInicio = dtInicio & " " & "00:00:01"
+            ' The range starts at midnight, so entries stamped exactly 0:00:00 fall
+            ' inside it.
+            dtInicio = dtInicio & " " & "00:00:00"
         End If
 
         If dtFinal.Length < 1 Then
@@ -74,16 +74,21 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
                 lb_aviso.Visible = True
             End If
             Exit Sub
+        ElseIf Not IsDate(dtInicio) Or Not IsDate(dtFinal) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass += " alert-danger"
+            Exit Sub
         ElseIf Convert.ToDateTime(dtInicio) > Convert.ToDateTime(dtFinal) Then
             lb_aviso.Text = "Inconsistência na seleção das datas"
             lb_aviso.Visible = True
             tx_dtInicial.CssClass += " alert-danger"
             Exit Sub
         End If
-        ' Remove(10) keeps the first ten characters, so "dd/MM/yyyy 00:00:01" becomes
-        ' "dd/MM/yyyy". This assumes a ten-character date.
+        ' The date part of dtInicio is shown as "dd/MM/yyyy", whatever the
+        ' length of the typed date.
         lb_periodo.Text = "Período de 0h00min à 23h59min de " &
-            dtInicio.Remove(10) &
+            String.Format("{0:dd/MM/yyyy}", Convert.ToDateTime(dtInicio)) &
             " - Gerado na data de " &
             String.Format("{0:dd/MM/yyyy HH:mm:ss}", Date.Now)
 
@@ -102,9 +107,9 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
                 ultimaLinha = GridRel.Rows.Count - 1
             End If
 
-            GridExcel.DataSource = tbGrid
-            GridExcel.DataBind()
         End If
+        GridExcel.DataSource = tbGrid
+        GridExcel.DataBind()
 
     End Sub
 
@@ -179,7 +184,9 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
 
                 dataini = Convert.ToDateTime(tx_dtInicial.Text.ToString & " " & "0:0:0")
                 datafin = Convert.ToDateTime(tx_dtInicial.Text.ToString & " " & "23:59:59")
+                Dim perfilAtual As String = dd_perfil.SelectedValue
                 CarregaBoxes()
+                dd_perfil.SelectedValue = perfilAtual
 
             Catch
                 lb_aviso.Text = "Data Inválida"
