@@ -109,6 +109,14 @@ Public Class RelatoriosTests
         nav.Abre("R9HistoricoIngresso.aspx")
         Assert.EndsWith("/login.aspx", nav.Url, StringComparison.OrdinalIgnoreCase)
 
+        ' A session that a later sign-in of the same operator replaced is refused on a postback too.
+        Dim apelido = Operadores.Cria("ADM", 1), depois As New Navegador()
+        Operadores.Entra(nav, apelido)
+        nav.Abre("R9HistoricoIngresso.aspx")
+        Operadores.Entra(depois, apelido)
+        nav.Clica("bt_pesquisar")
+        Assert.EndsWith("/login.aspx", nav.Url, StringComparison.OrdinalIgnoreCase)
+
         ' A monitor is sent to the login page, which hands a signed-in user back to his own module.
         Dim monitor As New Navegador()
         Operadores.Entra(monitor, Operadores.Cria("MNTDOR", 0))
