@@ -30,21 +30,23 @@ Public Class acesso_dados_crsamu
             reader.Close()
             Return dt
         Catch ex As Exception
+            Throw
         Finally
             ' Runs on success and on failure, so the connection is closed in both cases.
             command.Connection.Close()
         End Try
-        ' Any failure is swallowed without tracing, and callers get Nothing.
+        ' Failures are passed on to the caller from the Catch block.
         Return Nothing
     End Function
 
     Public Shared Function ExecuteNoneQuery(command As DbCommand) As Integer
-        ' Stays -1 when opening or running the command fails, since that error is swallowed.
+        ' Stays -1 until the command has run; opening or running errors reach the caller.
         Dim res As Integer = -1
         Try
             command.Connection.Open()
             res = command.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         Finally
             command.Connection.Close()
         End Try
