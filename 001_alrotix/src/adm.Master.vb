@@ -130,18 +130,21 @@ Partial Public Class adm
         Dim cmd As DbCommand
         Dim ID As Integer
         Dim dt As DataTable
+        Dim atual As Integer
 
         cmd = Acesso_Dados.CreateCommand
 
-        cmd.CommandText = "SELECT OperadorID From ParametrosGerais"
-        dt = Acesso_Dados.ExecuteReader(cmd)
+        Do
+            cmd.CommandText = "SELECT OperadorID From ParametrosGerais"
+            dt = Acesso_Dados.ExecuteReader(cmd)
 
-        ID = dt.Rows(0).Item("OperadorID") + 1
-        If ID = 90 Then ID = 101
-        dt.Clear()
+            atual = dt.Rows(0).Item("OperadorID")
+            ID = atual + 1
+            If ID = 90 Then ID = 101
+            dt.Clear()
 
-        cmd.CommandText = "Update ParametrosGerais set OperadorId=" & CStr(ID)
-        Acesso_Dados.ExecuteNoneQuery(cmd)
+            cmd.CommandText = "Update ParametrosGerais set OperadorId=" & CStr(ID) & " where OperadorId=" & CStr(atual)
+        Loop Until Acesso_Dados.ExecuteNoneQuery(cmd) > 0
 
         Return ID
     End Function
