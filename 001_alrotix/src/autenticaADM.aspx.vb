@@ -93,7 +93,8 @@ Public Class autenticaADM
             End If
 
         Catch ex As Exception
-
+            lbErro.Text = "Erro ao autenticar. Tente novamente."
+            btEntrar.CssClass = "btn btn-danger"
         End Try
     End Sub
     Protected Sub LoginOk(ByVal operadorID As String, ByVal usuario As String)
