@@ -74,9 +74,13 @@ Public Class avaliacao
         cmd.Parameters.Add("@str_operadorID", SqlDbType.Int)
         cmd.Parameters("@str_operadorID").Value = Convert.ToInt32(str_operadorID)
 
-        cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            cmd.ExecuteNonQuery()
+        Finally
+            cn.Close()
+        End Try
 
-        Return Acesso_Dados.ExecuteReader(cmd)
+        Return New DataTable
 
     End Function
 
@@ -231,9 +235,13 @@ Public Class avaliacao
         cmd.Parameters("@str_obs").Value = str_obs
 
 
-        cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            cmd.ExecuteNonQuery()
+        Finally
+            cn.Close()
+        End Try
 
-        Return Acesso_Dados.ExecuteReader(cmd)
+        Return New DataTable
     End Function
 
     Public Shared Function busca_conduta(ByVal str_ocorrenciaID As String, ByVal str_VitimaID As String) As DataTable
@@ -254,7 +262,8 @@ Public Class avaliacao
     Public Shared Function busca_operador(ByVal str_operadorID As String) As DataTable
         Dim cmd As Data.Common.DbCommand
         cmd = Acesso_Dados.CreateCommand
-        cmd.CommandText = "Select OperadorNM from Operadores"
+        cmd.CommandText = "Select OperadorNM from Operadores where OperadorID = @operadorID"
+        adiciona_parametro(cmd, "@operadorID", str_operadorID)
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
 
