@@ -11,12 +11,12 @@ Public Class cl_base
         Dim p As Data.Common.DbParameter = cmd.CreateParameter
         p.ParameterName = nome
         Dim texto As String = If(valor, "").Trim()
+        If texto.Length >= 2 AndAlso texto.StartsWith("'") AndAlso texto.EndsWith("'") Then
+            texto = texto.Substring(1, texto.Length - 2).Replace("''", "'")
+        End If
         If texto = "" OrElse String.Equals(texto, "NULL", StringComparison.OrdinalIgnoreCase) Then
             p.Value = DBNull.Value
         Else
-            If texto.Length >= 2 AndAlso texto.StartsWith("'") AndAlso texto.EndsWith("'") Then
-                texto = texto.Substring(1, texto.Length - 2).Replace("''", "'")
-            End If
             p.Value = texto
         End If
         cmd.Parameters.Add(p)
