@@ -21,25 +21,25 @@ Public Class cl_pesquisa
 
 
         If Trim(strTelefoneDDD) <> "" And Trim(strTelefoneNM) <> "" And operadorID <> "0" Then
-            strSQL = "SELECT DISTINCT ROW_NUMBER() OVER(ORDER BY dthr DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
+            strSQL = "SELECT DISTINCT DENSE_RANK() OVER(ORDER BY dthr DESC, Ocorrencia.OcorrenciaID DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
                     & " FROM (Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID) INNER JOIN (SELECT DISTINCT OcorrenciaID, OperadorDestino FROM PosicaoOcorrencias) PosicaoOcorrencias ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
                     & " INNER JOIN CLASSIFICACAO_RISCO (nolock) on CLASSIFICACAO_RISCO.riscocod = Ocorrencia.riscocod " _
                     & "WHERE (((Ocorrencia.DtHr) >= @dataInicial) and ((Ocorrencia.DtHr) <= @dataFinal) AND ((Ocorrencia.TelefoneDDD)=@telefoneDDD) AND ((Ocorrencia.TelefoneNM)=@telefoneNM) AND ((PosicaoOcorrencias.OperadorDestino)=@operadorID)) " & strAux
 
         ElseIf Trim(strTelefoneDDD) <> "" And Trim(strTelefoneNM) <> "" And operadorID = "0" Then
-            strSQL = "SELECT DISTINCT ROW_NUMBER() OVER(ORDER BY dthr DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
+            strSQL = "SELECT DISTINCT DENSE_RANK() OVER(ORDER BY dthr DESC, Ocorrencia.OcorrenciaID DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
                    & " FROM Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID" _
                    & " INNER JOIN CLASSIFICACAO_RISCO (nolock) on CLASSIFICACAO_RISCO.riscocod = Ocorrencia.riscocod " _
                    & "WHERE ( ((Ocorrencia.DtHr) >= @dataInicial) and ((Ocorrencia.DtHr) <= @dataFinal) AND ((ocorrencia.TelefoneDDD)=@telefoneDDD) AND ((Ocorrencia.TelefoneNM)=@telefoneNM)) " & strAux
 
         ElseIf (Trim(strTelefoneDDD) = "" Or Trim(strTelefoneNM) = "") And operadorID <> "0" Then
-            strSQL = "SELECT DISTINCT ROW_NUMBER() OVER(ORDER BY dthr DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
+            strSQL = "SELECT DISTINCT DENSE_RANK() OVER(ORDER BY dthr DESC, Ocorrencia.OcorrenciaID DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
                     & " FROM (Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID) INNER JOIN (SELECT DISTINCT OcorrenciaID, OperadorDestino FROM PosicaoOcorrencias) PosicaoOcorrencias ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
                     & " INNER JOIN CLASSIFICACAO_RISCO (nolock) on CLASSIFICACAO_RISCO.riscocod = Ocorrencia.riscocod " _
                     & "WHERE ( ((Ocorrencia.DtHr) >= @dataInicial) and ((Ocorrencia.DtHr) <= @dataFinal) AND ((PosicaoOcorrencias.OperadorDestino)=@operadorID)) " & strAux
 
         Else
-            strSQL = "SELECT DISTINCT ROW_NUMBER() OVER(ORDER BY dthr DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
+            strSQL = "SELECT DISTINCT DENSE_RANK() OVER(ORDER BY dthr DESC, Ocorrencia.OcorrenciaID DESC) AS Row, Ocorrencia.OcorrenciaID AS OcorrenciaID,CLASSIFICACAO_RISCO.riscocor,Ocorrencia.OcorrenciaApelido, Ocorrencia.DTHR, Ocorrencia.telefoneDDD, Ocorrencia.telefoneNM" _
                     & " FROM Ocorrencia INNER JOIN Solicitante ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID " _
                     & " INNER JOIN CLASSIFICACAO_RISCO (nolock) on CLASSIFICACAO_RISCO.riscocod = Ocorrencia.riscocod " _
                     & "WHERE ( ((Ocorrencia.DtHr) >= @dataInicial) and ((Ocorrencia.DtHr) <= @dataFinal))" & strAux
@@ -93,7 +93,7 @@ Public Class cl_pesquisa
             Sql.AppendLine(" AND ((Ocorrencia.TelefoneDDD) = @cod_DDD) ")
             Sql.AppendLine(" AND ((Ocorrencia.TelefoneNM) = @nu_telefone) ")
         End If
-        If cod_ocorrencia.Length > 1 Then
+        If cod_ocorrencia.Trim.Length > 0 Then
             Sql.AppendLine(" AND (Right(Ocorrencia.OcorrenciaID,4) = @cod_ocorrencia) ")
         End If
 
@@ -117,7 +117,7 @@ Public Class cl_pesquisa
             cmm.Parameters.Add("@cod_DDD", SqlDbType.VarChar).Value = cod_DDD.Trim
             cmm.Parameters.Add("@nu_telefone", SqlDbType.VarChar).Value = nu_telefone.Trim
         End If
-        If cod_ocorrencia.Length > 1 Then
+        If cod_ocorrencia.Trim.Length > 0 Then
             cmm.Parameters.Add("@cod_ocorrencia", SqlDbType.BigInt).Value = Convert.ToInt64(cod_ocorrencia.Trim)
         End If
 
@@ -267,6 +267,7 @@ Public Class cl_pesquisa
                 dt.Load(reader)
 
                 For Each linha As DataRow In dt.Rows
+                    comandoDet.Clear()
                     comandoDet.AppendLine("SELECT DISTINCT")
                     comandoDet.AppendLine("    Ocorrencia.OcorrenciaID AS OcorrenciaID, ")
                     comandoDet.AppendLine("    Ocorrencia.OcorrenciaApelido, ")
@@ -301,15 +302,13 @@ Public Class cl_pesquisa
                     cmmDet.Parameters.Add("@ocorrenciaId", SqlDbType.VarChar).Value = OcorrenciaId
                     cmmDet.Parameters.Add("@veiculoId", SqlDbType.Int).Value = Convert.ToInt32(linha(0))
 
-                    Try
-                        If cmmDet.ExecuteReader().HasRows Then
+                    Using readerDet As SqlClient.SqlDataReader = cmmDet.ExecuteReader()
+                        If readerDet.HasRows Then
                             Return True
                         End If
-                        Return False
-                    Catch ex As Exception
-                        Return False
-                    End Try
+                    End Using
                 Next
+                Return False
             Else
                 Return False
             End If
