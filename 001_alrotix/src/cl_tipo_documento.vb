@@ -27,9 +27,11 @@ Public Class cl_tipo_documento
     End Function
     Public Shared Function atualizaregistro(ByVal x As String, ByVal descricao As String, ByVal regAtivo As String, ByVal ativacaoDT As String, ByVal inativacaoDT As String) As Integer
         Dim cmd As Common.DbCommand = Acesso_Dados.CreateCommand
-        cmd.CommandText = "UPDATE TBS_Orgao_Emissor_Doc_Identidade SET Orgao_Emissor = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE Cod = @cod"
+        cmd.CommandText = "UPDATE TBS_Orgao_Emissor_Doc_Identidade SET Orgao_Emissor = @descricao,RegAtivo=@regAtivo, AtivacaoDT=@ativacaoDT,InativacaoDT = @inativacaoDT  WHERE Cod = @cod"
         AdicionaParametro(cmd, "@descricao", descricao)
         AdicionaParametro(cmd, "@regAtivo", regAtivo)
+        AdicionaParametroData(cmd, "@ativacaoDT", ativacaoDT)
+        AdicionaParametroData(cmd, "@inativacaoDT", inativacaoDT)
         AdicionaParametro(cmd, "@cod", x)
         Return Acesso_Dados.ExecuteNoneQuery(cmd)
     End Function
@@ -45,6 +47,18 @@ Public Class cl_tipo_documento
         Dim parametro As Common.DbParameter = cmd.CreateParameter()
         parametro.ParameterName = nome
         parametro.Value = If(valor, "")
+        cmd.Parameters.Add(parametro)
+    End Sub
+
+    Private Shared Sub AdicionaParametroData(ByVal cmd As Common.DbCommand, ByVal nome As String, ByVal valor As String)
+        Dim parametro As Common.DbParameter = cmd.CreateParameter()
+        parametro.ParameterName = nome
+        Dim texto As String = If(valor, "").Trim()
+        If texto = "" OrElse String.Equals(texto, "NULL", StringComparison.OrdinalIgnoreCase) Then
+            parametro.Value = DBNull.Value
+        Else
+            parametro.Value = texto.Trim("'"c)
+        End If
         cmd.Parameters.Add(parametro)
     End Sub
 
