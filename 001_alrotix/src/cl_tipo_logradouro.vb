@@ -96,21 +96,12 @@ Public Class cl_tipo_logradouro
     Public Shared Function insereregistro(ByVal descricao As String, ByVal regativo As String, ByVal abreviatura As String) As Integer
         Dim objcmd As Common.DbCommand = Acesso_Dados.CreateCommand
 
-        '###############################################
-        '############ BUSCA VALOR PARA COLUNA COD ######
-        objcmd.CommandText = "SELECT (Max(Cod) + 1) as cod FROM  TBS_TP_Logradouro (nolock)"
-        ' On an empty table Max returns NULL, so Cod below becomes an empty string.
-        Dim dtb As DataTable = Acesso_Dados.ExecuteReader(objcmd)
-        Dim Cod As String = dtb.Rows(0)("Cod").ToString()
-        '###############################################
-
-
+        ' Cod is Max(Cod) + 1, or 0 on an empty table, read under a lock by the insert itself.
         objcmd.CommandText = "INSERT INTO TBS_TP_Logradouro (Logradouro, RegAtivo, AtivacaoDT, Abreviatura, Cod) " & _
-                             "VALUES (@descricao, @regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', @abreviatura, @cod)"
+                             "SELECT @descricao, @regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', @abreviatura, ISNULL(Max(Cod) + 1, 0) FROM TBS_TP_Logradouro WITH (UPDLOCK, HOLDLOCK)"
         AdicionaParametro(objcmd, "@descricao", descricao)
         AdicionaParametro(objcmd, "@regativo", regativo)
         AdicionaParametro(objcmd, "@abreviatura", abreviatura)
-        AdicionaParametro(objcmd, "@cod", Cod)
 
         Return Acesso_Dados.ExecuteNoneQuery(objcmd)
 
