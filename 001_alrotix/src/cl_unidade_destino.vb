@@ -110,7 +110,7 @@ Public Class cl_unidade_destino
     ''' </summary>
     Public Shared Function Seleciona_Codigo_Unidade() As Integer
         Dim objCMD As Common.DbCommand = Acesso_Dados.CreateCommand
-        objCMD.CommandText = "SELECT UNICD_ID From ParametrosGerais"
+        objCMD.CommandText = "UPDATE ParametrosGerais SET UNICD_ID = CASE WHEN UNICD_ID + 1 = 90 THEN 101 ELSE UNICD_ID + 1 END OUTPUT deleted.UNICD_ID"
 
         Dim dt As DataTable = Acesso_Dados.ExecuteReader(objCMD)
 
@@ -128,9 +128,7 @@ Public Class cl_unidade_destino
         ' Empties only the local table; the database is not touched.
         dt.Clear()
 
-        'Após pegar o "Próximo valor disponivel" é feito um UPDATE('Atualização') no ParametrosGerais para realizar a inserção deste valor na Tabela
-        objCMD.CommandText = "Update ParametrosGerais set UNICD_ID=" & intCod_Unidade
-        Acesso_Dados.ExecuteNoneQuery(objCMD)
+        'O UPDATE('Atualização') no ParametrosGerais com o "Próximo valor disponivel" já foi feito na mesma instrução da leitura
 
         Return intCod_Unidade
     End Function

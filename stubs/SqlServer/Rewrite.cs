@@ -240,7 +240,7 @@ public static class Rewrite
         if (first.Is("SELECT") || first.Is("WITH")) rw.CurCmd = 0xC1;
         else if (first.Is("INSERT")) { rw.CurCmd = 0xC3; if (!t[1].Is("INTO")) t.Insert(1, new Tok(TK.Word, "INTO")); Identity(t, rw, columns); }
         else if (first.Is("DELETE")) { rw.CurCmd = 0xC4; if (!t[1].Is("FROM")) t.Insert(1, new Tok(TK.Word, "FROM")); }
-        else if (first.Is("UPDATE")) { rw.CurCmd = 0xC5; UpdateSet(t); }
+        else if (first.Is("UPDATE")) { rw.CurCmd = 0xC5; UpdateSet(t); if (OutputDeleted(t, rw)) return rw; }
         else if (first.Is("TRUNCATE")) rw.CurCmd = 0;
         rw.Sql.Add(Emit(t));
         return rw;
@@ -567,6 +567,19 @@ public static class Rewrite
                 atItem = false;
             }
         }
+    }
+
+    /// <summary>UPDATE t SET ... OUTPUT deleted.c [WHERE ...] → the rows as they stood before the update,
+    /// read and locked by the same statement that updates them.</summary>
+    static bool OutputDeleted(List<Tok> t, Rewritten rw)
+    {
+        int o = t.FindIndex(x => x.Is("OUTPUT")), set = t.FindIndex(x => x.Is("SET"));
+        if (o < 0 || set < 0) return false;
+        int w = t.FindIndex(o, x => x.Is("WHERE")); if (w < 0) w = t.Count;
+        string table = Emit(t, 1, set), where = Emit(t, w);
+        rw.Sql.Add($"WITH deleted AS (SELECT * FROM {table} {where} FOR UPDATE), updated AS ({Emit(t, 0, o)} {where}) SELECT {Emit(t, o + 1, w)} FROM deleted");
+        rw.CurCmd = 0xC1;
+        return true;
     }
 
     /// <summary>INSERT without a column list leaves out the identity column, as in SQL Server; an INSERT
