@@ -35,10 +35,10 @@ Public Class ocorrencia_controle
                    & "INNER JOIN PosicaoOcorrencias (nolock) ON Ocorrencia.OcorrenciaID = PosicaoOcorrencias.OcorrenciaID " _
                    & "INNER JOIN Solicitante (nolock) ON Ocorrencia.OcorrenciaID = Solicitante.OcorrenciaID " _
                    & "LEFT OUTER JOIN CLASSIFICACAO_RISCO ON Ocorrencia.RISCOCOD = CLASSIFICACAO_RISCO.RISCOCOD " _
-                   & "WHERE (PosicaoOcorrencias.DestinoDTHR IS NULL) " _
+                   & "WHERE Ocorrencia.Expirado NOT IN (1) AND ((PosicaoOcorrencias.DestinoDTHR IS NULL) " _
                    & "AND (PosicaoOcorrencias.OperadorDestino = @UsuarioID) " _
             & "OR (PosicaoOcorrencias.DestinoDTHR IS NULL)" _
-            & " AND Ocorrencia.Expirado NOT IN (1) AND (PosicaoOcorrencias.OperadorDestino = 93) AND (PosicaoOcorrencias.OperadorOrigem = @UsuarioID) " _
+            & " AND (PosicaoOcorrencias.OperadorDestino = 93) AND (PosicaoOcorrencias.OperadorOrigem = @UsuarioID)) " _
             & " ORDER BY CLASSIFICACAO_RISCO.SEQ"
 
         ElseIf ProfissionalTP = "TARM" Then
