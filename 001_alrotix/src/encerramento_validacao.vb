@@ -187,7 +187,7 @@ Public Class encerramento_validacao
                         For Each odrFilho As DataRow In objDsOcorrenciaVinculada2.Rows
                             Dim dsVeiculosVinculados As Long
                             dsVeiculosVinculados = odrPai("OcorrenciaP")
-                            codEncerramentoTemp = VeiculosVinculadosCheck(objDsOcorrenciaVinculada2)
+                            codEncerramentoTemp = VeiculosVinculadosCheck(objDsOcorrenciaVinculada)
                         Next
                     Else
                         codEncerramentoTemp = VeiculosVinculadosCheck(objDsOcorrenciaVinculada)

@@ -202,6 +202,13 @@ Public Class OcorrenciaTests
         ' A doctor held it: only a doctor may close it.
         Assert.Equal("4", encerramento_validacao.Encerramento(id.ToString, "TARM"))
         Assert.Equal("0", encerramento_validacao.Encerramento(id.ToString, "MEDICO"))
+
+        ' Secondary of a primary that is itself secondary: the middle one's pending request counts.
+        Dim meio = Aberta(), topo = Aberta()
+        Banco.Executa("INSERT INTO RelacionaOcorrencias (OcorrenciaP, OcorrenciaS) VALUES (@m, @o), (@t, @m)", "@m", meio, "@o", id, "@t", topo)
+        Ocorrencias.CriaEnvio(meio, "USA")
+        Banco.Executa("UPDATE FORMEQUIPE_SolicitacaoVeiculo SET StatusEnvio = 0 WHERE OcorrenciaID = @m", "@m", meio)
+        Assert.Equal("7", encerramento_validacao.Encerramento(id.ToString, "MEDICO"))
     End Sub
 
     <Fact>
