@@ -27,7 +27,12 @@ Public Class estat
         cmd.Parameters("@dtFim").Value = DtFim
         ' COUNT without GROUP BY always yields one row. Load reads the reader to its end and
         ' closes it, and CloseConnection then closes the connection.
-        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            cn.Close()
+            Throw
+        End Try
         If dr.HasRows Then
             tb.Load(dr)
         End If
@@ -54,7 +59,12 @@ Public Class estat
         cmd.Parameters("@dtInicio").Value = DtInicio
         cmd.Parameters.Add("@dtFim", SqlDbType.DateTime)
         cmd.Parameters("@dtFim").Value = DtFim
-        dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Try
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+        Catch
+            cn.Close()
+            Throw
+        End Try
         If dr.HasRows Then
             tb.Load(dr)
         End If
