@@ -35,12 +35,14 @@ Public Class listas_selecao
     End Function
     Public Shared Function lista_Municipios(RegAtivo As String, EstadoID As String) As DataTable
         Dim cmd As Data.Common.DbCommand = Acesso_Dados.CreateCommand()
-        cmd.CommandText = "Select Municipio,Cod_Municipio from TBS_Municipios_IBGE (nolock) Where UF = " & EstadoID & " and RegAtivo in (" & RegAtivo & ") order by Municipio"
+        cmd.CommandText = "Select Municipio,Cod_Municipio from TBS_Municipios_IBGE (nolock) Where UF = @EstadoID and RegAtivo in (" & RegAtivo & ") order by Municipio"
+        AdicionaParametro(cmd, "@EstadoID", EstadoID)
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
     Public Shared Function lista_Bairro(RegAtivo As String, MunicipioID As String) As DataTable
         Dim cmd As Data.Common.DbCommand = Acesso_Dados.CreateCommand()
-        cmd.CommandText = "Select Cod_Bairro, BairroDS From TB_BAIRRO (nolock) WHERE COD_MUNICIPIO = '" & MunicipioID & " ' and RegAtivo in (" & RegAtivo & ") ORDER BY BairroDS ASC"
+        cmd.CommandText = "Select Cod_Bairro, BairroDS From TB_BAIRRO (nolock) WHERE COD_MUNICIPIO = @MunicipioID and RegAtivo in (" & RegAtivo & ") ORDER BY BairroDS ASC"
+        AdicionaParametro(cmd, "@MunicipioID", MunicipioID)
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
     Public Shared Function lista_Operador_OnLine(OperadorID As Integer) As DataTable
@@ -50,7 +52,8 @@ Public Class listas_selecao
     End Function
     Public Shared Function lista_Motivo_Ocorrencia(RegAtivo As String, TipoID As String) As DataTable
         Dim cmd As Data.Common.DbCommand = Acesso_Dados.CreateCommand()
-        cmd.CommandText = "Select MotivoDS,MotivoID from Motivo (nolock) Where TipoID = " & TipoID & " and RegAtivo in (" & RegAtivo & ") order by MotivoDS"
+        cmd.CommandText = "Select MotivoDS,MotivoID from Motivo (nolock) Where TipoID = @TipoID and RegAtivo in (" & RegAtivo & ") order by MotivoDS"
+        AdicionaParametro(cmd, "@TipoID", TipoID)
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
     Public Shared Function lista_ProgramaSaude(TelefoneDDD As String, TelefoneNM As String) As DataTable
@@ -150,7 +153,8 @@ Public Class listas_selecao
 "WHERE Ocorrencia.OcorrenciaFinalDT Is Null AND " & _
 "(Ocorrencia.EXPIRADO = 0) AND " & _
 "Solicitante.TelefoneNM <>'' " & _
-"and Ocorrencia.OcorrenciaID <> " & str_ocorrenciaID
+"and Ocorrencia.OcorrenciaID <> @OcorrenciaID"
+        AdicionaParametro(cmd, "@OcorrenciaID", str_ocorrenciaID)
         Return Acesso_Dados.ExecuteReader(cmd)
     End Function
 End Class
