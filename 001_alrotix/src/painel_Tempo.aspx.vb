@@ -24,8 +24,8 @@ Partial Class painel_tempo
         If Not Page.IsPostBack Then
 
 
-            ' These placeholders stay on screen for any query that returns nothing. The empty
-            ' Catch also leaves every later label at "0000" once an exception occurs.
+            ' These placeholders stay on screen for any query that returns nothing. An exception
+            ' is passed on to the page's error handling.
             lbl_Estat_Ligacoes.Text = "0000"
             lbl_Estat_Trotes.Text = "0000"
             lbl_Esta_TempoResposta.Text = "0000"
@@ -71,6 +71,7 @@ Partial Class painel_tempo
                         lbl_Esta_TempoResposta.Text = IIf(IsDBNull(dtt.Rows(0)("TEMPO")) = True, "0000", dtt.Rows(0)("TEMPO"))
                     End If
                 End If
+                reader.Close()
 
                 dtt.Clear()
 
@@ -85,6 +86,7 @@ Partial Class painel_tempo
                         lbl_Estat_Tempo_TARM.Text = IIf(IsDBNull(dtt.Rows(0)("TEMPO")) = True, "0000", dtt.Rows(0)("TEMPO"))
                     End If
                 End If
+                reader.Close()
 
                 dtt.Clear()
 
@@ -99,11 +101,12 @@ Partial Class painel_tempo
                         lbl_Estat_Tempo_MR.Text = IIf(IsDBNull(dtt.Rows(0)("TEMPO")) = True, "0000", dtt.Rows(0)("TEMPO"))
                     End If
                 End If
+                reader.Close()
 
                 dtt.Clear()
 
             Catch ex As Exception
-
+                Throw
             End Try
         End If
 
