@@ -113,10 +113,10 @@ Public Class pesquisa_ocorrencia_operacao
     Sub MontaGrid(ByVal dtt As DataTable)
 
         For i As Integer = 0 To dtt.Rows.Count - 1
-            str = str & "<tr><td width='332'>" & dtt.Rows(i)("OcorrenciaID").ToString & _
-                "</td><td width='332'>" & dtt.Rows(i)("DTHR").ToString & "</td> <td width='336'>" & dtt.Rows(i)("OcorrenciaApelido").ToString & _
-                "</td><td width='100'>" & dtt.Rows(i)("telefoneDDD").ToString & " " & dtt.Rows(i)("telefoneNM").ToString & _
-                "</td><td width='111'><a class='icone ico-vizualizar' href='ficha-ocorrencia.aspx?ocorrenciaID=" & dtt.Rows(i)("OcorrenciaID").ToString & "' alt='Ficha Atendimento'></a></td></tr>"
+            str = str & "<tr><td width='332'>" & Server.HtmlEncode(dtt.Rows(i)("OcorrenciaID").ToString) & _
+                "</td><td width='332'>" & Server.HtmlEncode(dtt.Rows(i)("DTHR").ToString) & "</td> <td width='336'>" & Server.HtmlEncode(dtt.Rows(i)("OcorrenciaApelido").ToString) & _
+                "</td><td width='100'>" & Server.HtmlEncode(dtt.Rows(i)("telefoneDDD").ToString) & " " & Server.HtmlEncode(dtt.Rows(i)("telefoneNM").ToString) & _
+                "</td><td width='111'><a class='icone ico-vizualizar' href='ficha-ocorrencia.aspx?ocorrenciaID=" & Server.HtmlEncode(Server.UrlEncode(dtt.Rows(i)("OcorrenciaID").ToString)) & "' alt='Ficha Atendimento'></a></td></tr>"
 
         Next
 
