@@ -217,6 +217,8 @@ Public Class R2ChamadasTipo
 
 
         GridRel.DataBind()
+        GridExcel.DataSource = GridRel.DataSource
+        GridExcel.DataBind()
 
         If (GridRel.Rows.Count > 1) Then
             If GridRel.Rows.Count < 40 Then
@@ -314,6 +316,7 @@ Public Class R2ChamadasTipo
 
     Protected Function ValidaData(dtInicial As String, dtFinal As String) As Boolean
         ' Styles are reset first so " alert-danger" does not pile up across postbacks.
+        Dim dIni As DateTime, dFim As DateTime
         tx_dtInicial.CssClass = "form-control input-sm"
         tx_dtFinal.CssClass = "form-control input-sm"
 
@@ -330,7 +333,13 @@ Public Class R2ChamadasTipo
 
             End If
             Return False
-        ElseIf DateTime.Compare(Convert.ToDateTime(dtInicial), Convert.ToDateTime(dtFinal)) > 0 Then
+        ElseIf Not DateTime.TryParse(dtInicial, dIni) OrElse Not DateTime.TryParse(dtFinal, dFim) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass += " alert-danger"
+            tx_dtFinal.CssClass += " alert-danger"
+            Return False
+        ElseIf DateTime.Compare(dIni, dFim) > 0 Then
             lb_aviso.Text = "Inconsistência na seleção das datas"
             lb_aviso.Visible = True
             tx_dtInicial.CssClass += " alert-danger"
