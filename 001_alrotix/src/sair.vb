@@ -9,7 +9,7 @@ Public Class sair
         cmd.CommandText = "Update OperadoresDados Set Logado = 0, Operador_Ramal=null Where OperadorID = " & usuarioID & " " & _
                           "delete From OperadoresLogados Where OperadorID = " & usuarioID & " " & _
                           "UPDATE  OperadoresLogs " & _
-                          "SET LogSaiDT = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "' WHERE  MovimentacaoDTHR =(SELECT  TOP 1 MovimentacaoDTHR FROM OperadoresLogs WHERE OperadorID = " & usuarioID & " ORDER BY MovimentacaoDTHR DESC)"
+                          "SET LogSaiDT = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "' WHERE OperadorID = " & usuarioID & " AND MovimentacaoDTHR =(SELECT  TOP 1 MovimentacaoDTHR FROM OperadoresLogs WHERE OperadorID = " & usuarioID & " ORDER BY MovimentacaoDTHR DESC)"
         Acesso_Dados.ExecuteNoneQuery(cmd)
     End Sub
     Public Shared Sub Tratamento_Trava_Ocorrencia(ByVal usuarioID As Integer)

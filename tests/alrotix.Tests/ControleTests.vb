@@ -164,6 +164,8 @@ Public Class ControleTests
         Assert.Equal(0, CInt(Banco.Valor("SELECT Logado FROM OperadoresDados WHERE OperadorID = @id", "@id", id)))
         Assert.IsType(Of DateTime)(Banco.Valor("SELECT LogSaiDT FROM OperadoresLogs WHERE OperadorID = @id", "@id", id))
         Assert.Equal(DBNull.Value, Banco.Valor("SELECT LogSaiDT FROM OperadoresLogs WHERE OperadorID = @id", "@id", outro))
+        sair.Sair(id)
+        Assert.Equal(DBNull.Value, Banco.Valor("SELECT LogSaiDT FROM OperadoresLogs WHERE OperadorID = @id", "@id", outro))
     End Sub
 
     <Fact>
