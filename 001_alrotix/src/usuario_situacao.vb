@@ -24,7 +24,7 @@ Public Class usuario_situacao
     ''' </summary>
     Public Shared Function validaLoginUnico(ByVal sessOperador As String) As Boolean
         Dim validaUsuario As String
-        validaUsuario = HttpContext.Current.Session("OperadorID1").ToString
+        validaUsuario = Convert.ToString(HttpContext.Current.Session("OperadorID1"))
         If validaUsuario <> String.Empty Then
             Dim Usuario_Busca As DataTable = usuario_seleciona.UsuarioSelecionaID(HttpContext.Current.Session("OperadorID1"))
 
@@ -57,14 +57,14 @@ Public Class usuario_situacao
     ''' </summary>
     Public Shared Function acessoAdmin(ByVal sessoperador As String) As Boolean
         Dim validaUsuario As String
-        validaUsuario = HttpContext.Current.Session("OperadorID1").ToString
+        validaUsuario = Convert.ToString(HttpContext.Current.Session("OperadorID1"))
         If validaUsuario <> String.Empty Then
             Dim Usuario_Busca As DataTable = usuario_seleciona.UsuarioSelecionaID(HttpContext.Current.Session("OperadorID1"))
             If Usuario_Busca.Rows.Count > 0 Then
                 Dim operadorApelido = Usuario_Busca.Rows(0)("OperadorApelido")
                 Usuario_Busca.Clear()
                 Usuario_Busca = usuario_seleciona.UsuarioSeleciona(operadorApelido)
-                If Convert.ToInt32(Usuario_Busca.Rows(0)("AcessoTP")) = 1 Then
+                If Usuario_Busca.Rows.Count > 0 AndAlso Convert.ToInt32(Usuario_Busca.Rows(0)("AcessoTP")) = 1 Then
                     Return True
                 Else
                     Return False
