@@ -638,13 +638,11 @@ Public Class util
 
     End Function
     ''' <summary>
-    ''' Convert.ToDateTime parses with the current culture and throws on text it cannot read. CDate
-    ''' turns the formatted text back into a Date, and returning it as String formats it again in
-    ''' the current culture. The output layout therefore depends on the server culture, not on the
-    ''' format string.
+    ''' Convert.ToDateTime parses with the current culture and throws on text it cannot read. The
+    ''' parsed date is returned as text in the year-first layout given by the format string.
     ''' </summary>
     Public Shared Function FormatData(data As String) As String
-        Return CDate(Format(Convert.ToDateTime(data), "yyyy/MM/dd HH:mm:ss"))
+        Return Format(Convert.ToDateTime(data), "yyyy/MM/dd HH:mm:ss")
     End Function
     Public Shared Function FormataData_PosOco(data As String) As String
         ' In Visual Basic a Nothing string equals "", so both show " - ".
