@@ -42,6 +42,7 @@ Public Class Acesso_Dados
             reader.Close()
             Return dt
         Catch ex As Exception
+            Throw
         Finally
             command.Connection.Close()
         End Try
@@ -52,6 +53,7 @@ Public Class Acesso_Dados
             command.Connection.Open()
             dr = command.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         Finally
             command.Connection.Close()
         End Try
