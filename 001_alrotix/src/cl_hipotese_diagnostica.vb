@@ -10,6 +10,21 @@ Public Class cl_hipotese_diagnostica
         cmd.Parameters.Add(parametro)
     End Sub
 
+    Private Shared Sub adiciona_parametro_data(ByVal cmd As Common.DbCommand, ByVal nome As String, ByVal valor As String)
+        Dim parametro As Common.DbParameter = cmd.CreateParameter()
+        parametro.ParameterName = nome
+        Dim texto As String = If(valor, "").Trim()
+        If texto.Length >= 2 AndAlso texto.StartsWith("'") AndAlso texto.EndsWith("'") Then
+            texto = texto.Substring(1, texto.Length - 2).Replace("''", "'")
+        End If
+        If texto = "" OrElse String.Equals(texto, "NULL", StringComparison.OrdinalIgnoreCase) Then
+            parametro.Value = DBNull.Value
+        Else
+            parametro.Value = texto
+        End If
+        cmd.Parameters.Add(parametro)
+    End Sub
+
     Shared Function strSQL()
         Return " SELECT " & _
               "  ROW_NUMBER() OVER(ORDER BY CIDXDS ASC) AS Row, " & _
@@ -51,8 +66,10 @@ Public Class cl_hipotese_diagnostica
     Public Shared Function atualizaregistro(ByVal x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String) As Integer
         Dim cmd As Common.DbCommand
         cmd = Acesso_Dados.CreateCommand
-        cmd.CommandText = "UPDATE CIDX SET CIDXDS = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE CIDXCOD =@codigo"
+        cmd.CommandText = "UPDATE CIDX SET CIDXDS = @descricao,RegAtivo=@regAtivo, AtivacaoDT=@ativacaoDT,InativacaoDT = @inativacaoDT  WHERE CIDXCOD =@codigo"
         adiciona_parametro(cmd, "@descricao", descricao)
+        adiciona_parametro_data(cmd, "@ativacaoDT", ativacaoDT)
+        adiciona_parametro_data(cmd, "@inativacaoDT", inativacaoDT)
         adiciona_parametro(cmd, "@regAtivo", regAtivo)
         adiciona_parametro(cmd, "@codigo", x)
         Return Acesso_Dados.ExecuteNoneQuery(cmd)
