@@ -8,51 +8,50 @@ Partial Public Class adm
     Dim strUsuario As String
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        If Not Page.IsPostBack Then
-            Dim dt As DataTable
-            Dim strIP As String
-            If CStr(Session("OperadorID1")) = "" Then Response.Redirect("~/Login.aspx")
-            If Not Session("OperadorID1").ToString = "" Then
-                dr = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID1"))
-                If dr.Rows.Count > 0 Then
-                    strUsuario = dr.Rows(0).Item("OperadorApelido")
-                    dr.Clear()
-                    Try
-                        If Not Session("sessaoUsuario").ToString = Application.Item(strUsuario).ToString Then
-                            Session.Remove("OperadorID1")
-                            Response.Redirect("~/Login.aspx")
-                        End If
-                    Catch ex As Exception
+        ' Checks run on every load, including postbacks.
+        Dim dt As DataTable
+        Dim strIP As String
+        If CStr(Session("OperadorID1")) = "" Then Response.Redirect("~/Login.aspx")
+        If Not Session("OperadorID1").ToString = "" Then
+            dr = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID1"))
+            If dr.Rows.Count > 0 Then
+                strUsuario = dr.Rows(0).Item("OperadorApelido")
+                dr.Clear()
+                Try
+                    If Not Session("sessaoUsuario").ToString = Application.Item(strUsuario).ToString Then
                         Session.Remove("OperadorID1")
                         Response.Redirect("~/Login.aspx")
-                    End Try
-                End If
+                    End If
+                Catch ex As Exception
+                    Session.Remove("OperadorID1")
+                    Response.Redirect("~/Login.aspx")
+                End Try
             End If
-            dr = usuario_seleciona.UsuarioSeleciona(strUsuario)
-            If Not Convert.ToInt32(dr.Rows(0)("AcessoTP")) = 1 Then Response.Redirect("~/Login.aspx")
-            lbl_Regiao.Text = System.Configuration.ConfigurationManager.AppSettings("MunicipioNM")
-            dr = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID1"))
-            lbl_operador.Text = dr.Rows(0).Item("OperadorApelido").ToString
-            dr.Clear()
-
-            dt = geral.geral_versao
-            lbl_Versao.Text = dt.Rows(0).Item("Valor")
-            dt.Clear()
-
-            strIP = Request.ServerVariables("HTTP_X_FORWARDED_FOR")
-            If strIP = "" Or strIP Is Nothing Then
-                strIP = Request.ServerVariables("REMOTE_ADDR")
-            End If
-            lbl_ip.Text = strIP
-
-            dt = geral.geral_ultimo_acesso(Session("OperadorID1"))
-            If dt.Rows.Count > 1 Then
-                lbl_ultimoacesso.Text = dt.Rows(1).Item("dt_ultimoacesso")
-            Else
-                lbl_ultimoacesso.Text = " - "
-            End If
-            dt.Clear()
         End If
+        dr = usuario_seleciona.UsuarioSeleciona(strUsuario)
+        If Not Convert.ToInt32(dr.Rows(0)("AcessoTP")) = 1 Then Response.Redirect("~/Login.aspx")
+        lbl_Regiao.Text = System.Configuration.ConfigurationManager.AppSettings("MunicipioNM")
+        dr = usuario_seleciona.UsuarioSelecionaID(Session("OperadorID1"))
+        lbl_operador.Text = dr.Rows(0).Item("OperadorApelido").ToString
+        dr.Clear()
+
+        dt = geral.geral_versao
+        lbl_Versao.Text = dt.Rows(0).Item("Valor")
+        dt.Clear()
+
+        strIP = Request.ServerVariables("HTTP_X_FORWARDED_FOR")
+        If strIP = "" Or strIP Is Nothing Then
+            strIP = Request.ServerVariables("REMOTE_ADDR")
+        End If
+        lbl_ip.Text = strIP
+
+        dt = geral.geral_ultimo_acesso(Session("OperadorID1"))
+        If dt.Rows.Count > 1 Then
+            lbl_ultimoacesso.Text = dt.Rows(1).Item("dt_ultimoacesso")
+        Else
+            lbl_ultimoacesso.Text = " - "
+        End If
+        dt.Clear()
     End Sub
 
     Protected Sub lnk_sair_Click(sender As Object, e As EventArgs) Handles lnk_sair.Click
