@@ -221,7 +221,7 @@ Public Class R1ChamadasRecebidas
                 Dim tempDtFinal As DateTime = Convert.ToDateTime(tx_dtFinal.Text.ToString() & " 23:59:59")
                 CarregaBox(tempDtInicial, tempDtFinal)
 
-            Catch ex As Exception
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass += " alert-danger"
                 tx_dtFinal.CssClass += " alert-danger"

@@ -429,7 +429,7 @@ Public Class R3EnvioVeiculos
 
                 CarregaBoxes(dtInicio, dtFinal)
 
-            Catch
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass &= " alert-danger"
                 tx_dtFinal.CssClass &= " alert-danger"

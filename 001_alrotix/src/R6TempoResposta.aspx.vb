@@ -176,7 +176,7 @@ Public Class R6TempoResposta
                 dtFinal = RelFiltro.geraDataFinal(dtInicio, pDateType)
                 CarregaBoxes(dtInicio, dtFinal)
 
-            Catch
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass &= " alert-danger"
                 tx_dtFinal.CssClass &= " alert-danger"

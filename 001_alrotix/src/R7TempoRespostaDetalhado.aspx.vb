@@ -207,7 +207,7 @@ Public Class R7TempoRespostaDetalhado
                 Dim dataFinal As DateTime = Convert.ToDateTime(tx_dtFinal.Text.ToString() + " 23:59:59")
 
                 CarregaBoxes(dataInicio, dataFinal)
-            Catch
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass += " alert-danger"
                 tx_dtFinal.CssClass += " alert-danger"

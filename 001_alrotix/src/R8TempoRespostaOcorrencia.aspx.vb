@@ -178,7 +178,7 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
                 datafin = Convert.ToDateTime(tx_dtFinal.Text.ToString & " " & "23:59:59")
                 CarregaBoxes(dataini, datafin)
 
-            Catch
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass += " alert-danger"
                 tx_dtFinal.CssClass += " alert-danger"

@@ -188,7 +188,7 @@ Public Class R9HistoricoIngresso : Inherits System.Web.UI.Page
                 CarregaBoxes()
                 dd_perfil.SelectedValue = perfilAtual
 
-            Catch
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass += " alert-danger"
                 lb_aviso.Visible = True

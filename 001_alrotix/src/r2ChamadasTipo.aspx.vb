@@ -297,7 +297,7 @@ Public Class R2ChamadasTipo
                 dtFinal = Convert.ToDateTime(tx_dtFinal.Text.ToString + " 23:59:59")
                 CarregaBox(dtInicio, dtFinal)
 
-            Catch
+            Catch ex As FormatException
                 lb_aviso.Text = "Data Inválida"
                 tx_dtInicial.CssClass += " alert-danger"
                 tx_dtFinal.CssClass += " alert-danger"
