@@ -256,6 +256,12 @@ Public Class R1ChamadasRecebidas
             End If
             Return False
 
+        ElseIf Not IsDate(dtInicial) OrElse Not IsDate(dtFinal) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass += " alert-danger"
+            tx_dtFinal.CssClass += " alert-danger"
+            Return False
         ElseIf Convert.ToDateTime(dtInicial) > Convert.ToDateTime(dtFinal) Then
 
             lb_aviso.Text = "Inconsistência na seleção das datas"

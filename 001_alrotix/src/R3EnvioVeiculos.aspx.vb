@@ -248,6 +248,11 @@ Public Class R3EnvioVeiculos
                 lb_aviso.Visible = True
                 tx_dtFinal.CssClass &= " alert-danger"
             End If
+        ElseIf Not IsDate(dtInicio) OrElse Not IsDate(dtFinal) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass &= " alert-danger"
+            tx_dtFinal.CssClass &= " alert-danger"
         ElseIf Convert.ToDateTime(dtInicio) > Convert.ToDateTime(dtFinal) Then
 
             lb_aviso.Text = "Inconsistência na seleção das datas"

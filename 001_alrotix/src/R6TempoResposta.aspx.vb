@@ -51,7 +51,8 @@ Public Class R6TempoResposta
             pDtInicial &= " 00:00:01"
         End If
 
-        pDtFinal = RelFiltro.geraDataFinal(pDtInicial, pDateType)
+        ' An unreadable start date is kept as it is, for the check below to report.
+        pDtFinal = If(IsDate(pDtInicial), RelFiltro.geraDataFinal(pDtInicial, pDateType), pDtInicial)
 
         tx_dtInicial.CssClass = "form-control input-sm"
         tx_dtFinal.CssClass = "form-control input-sm"
@@ -67,6 +68,11 @@ Public Class R6TempoResposta
                 tx_dtFinal.CssClass &= " alert-danger"
             End If
 
+        ElseIf Not IsDate(pDtInicial) OrElse Not IsDate(pDtFinal) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass &= " alert-danger"
+            tx_dtFinal.CssClass &= " alert-danger"
         ElseIf Convert.ToDateTime(pDtInicial) > Convert.ToDateTime(pDtFinal) Then
             lb_aviso.Text = "Inconsistência na seleção das datas"
             lb_aviso.Visible = True

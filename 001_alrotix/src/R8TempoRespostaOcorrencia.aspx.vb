@@ -84,6 +84,12 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
                 tx_dtFinal.CssClass += " alert-danger"
             End If
             Exit Sub
+        ElseIf Not IsDate(dtInicio) OrElse Not IsDate(dtFinal) Then
+            lb_aviso.Text = "Data Inválida"
+            lb_aviso.Visible = True
+            tx_dtInicial.CssClass += " alert-danger"
+            tx_dtFinal.CssClass += " alert-danger"
+            Exit Sub
         ElseIf Convert.ToDateTime(dtInicio) > Convert.ToDateTime(dtFinal) Then
             lb_aviso.Text = "Inconsistência na seleção das datas"
             lb_aviso.Visible = True
