@@ -88,11 +88,8 @@ Public Class R6TempoResposta
             GridRel.DataSource = tbGrid
             GridRel.DataBind()
 
-            ' The export grid is rebound only when the search returned rows.
-            If GridRel.Rows.Count > 0 Then
-                GridExcel.DataSource = tbGrid
-                GridExcel.DataBind()
-            End If
+            GridExcel.DataSource = tbGrid
+            GridExcel.DataBind()
 
         End If
     End Sub

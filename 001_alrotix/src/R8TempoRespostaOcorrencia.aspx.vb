@@ -114,10 +114,9 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
             ElseIf GridRel.PageIndex = GridRel.PageCount - 1 Then
                 ultimaLinha = GridRel.Rows.Count - 1
             End If
-
-            GridExcel.DataSource = tbGrid
-            GridExcel.DataBind()
         End If
+        GridExcel.DataSource = tbGrid
+        GridExcel.DataBind()
 
     End Sub
 
