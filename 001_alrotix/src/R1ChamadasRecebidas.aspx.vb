@@ -79,6 +79,8 @@ Public Class R1ChamadasRecebidas
         ' The "dd/MM/yyyy" text is parsed with the server culture, so the day must come first.
         GridRel.DataSource = Classes.Relatorio.ChamadosRecebidos(DateTime.Parse("01/01/" & ano), DateTime.Parse("31/12/" & ano), muns)
         GridRel.DataBind()
+        GridExcel.DataSource = GridRel.DataSource
+        GridExcel.DataBind()
 
         'Exibe Coluna Total Por Coluna
         If GridRel.Rows.Count > 1 Then
