@@ -198,10 +198,10 @@ Public Class R10Motivo
         If tx_dtInicial.Text = String.Empty And tx_dtFinal.Text = String.Empty Then
             Dim agora As String = String.Format("{0:yyyy}", DateTime.Now)
             dtInicio = Convert.ToDateTime("01/01/" & agora)
-            dtFim = Convert.ToDateTime("31/12/" & agora)
+            dtFim = Convert.ToDateTime("31/12/" & agora & " 23:59:59")
         Else
             dtInicio = Convert.ToDateTime(tx_dtInicial.Text)
-            dtFim = Convert.ToDateTime(tx_dtFinal.Text)
+            dtFim = Convert.ToDateTime(tx_dtFinal.Text & " 23:59:59")
         End If
 
         'motivo
@@ -224,7 +224,7 @@ Public Class R10Motivo
         Dim agora As String = String.Format("{0:yyyy}", DateTime.Now)
 
         DtInicio = "01/01/" & agora
-        DtFinal = "31/12/" & agora
+        DtFinal = "31/12/" & agora & " 23:59:59"
         tbGrid = Classes.Relatorio.MotivoGenero(DtInicio, DtFinal, municipios, 0, dd_genero.SelectedValue)
 
         GridRel.DataSource = tbGrid
@@ -256,7 +256,7 @@ Public Class R10Motivo
         If sDataInicio = "" AndAlso sDataFinal = "" Then
             Dim agora As String = String.Format("{0:yyyy}", DateTime.Now)
             sDataInicio = "01/01/" & agora
-            sDataFinal = "31/12/" & agora
+            sDataFinal = "31/12/" & agora & " 23:59:59"
         ElseIf sDataInicio <> "" AndAlso sDataFinal <> "" Then
             sDataInicio &= " 0:0:0"
             sDataFinal &= " 23:59:59"

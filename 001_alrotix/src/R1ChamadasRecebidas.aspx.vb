@@ -77,7 +77,7 @@ Public Class R1ChamadasRecebidas
         Dim muns As String = getMunicipios()
 
         ' The "dd/MM/yyyy" text is parsed with the server culture, so the day must come first.
-        GridRel.DataSource = Classes.Relatorio.ChamadosRecebidos(DateTime.Parse("01/01/" & ano), DateTime.Parse("31/12/" & ano), muns)
+        GridRel.DataSource = Classes.Relatorio.ChamadosRecebidos(DateTime.Parse("01/01/" & ano), DateTime.Parse("31/12/" & ano & " 23:59:59"), muns)
         GridRel.DataBind()
         GridExcel.DataSource = GridRel.DataSource
         GridExcel.DataBind()

@@ -213,7 +213,7 @@ Public Class R2ChamadasTipo
         Dim ano As String = String.Format("{0:yyyy}", DateTime.Now)
         Dim listaMunicipios As String = getMunicipios()
         getTituloRel(5)
-        GridRel.DataSource = Classes.Relatorio.ChamadosRecebidosPorTipo(box_municipio_selecionado.Items.Count, 5, DateTime.Parse("01/01/" + ano), DateTime.Parse("31/12/" + ano), listaMunicipios)
+        GridRel.DataSource = Classes.Relatorio.ChamadosRecebidosPorTipo(box_municipio_selecionado.Items.Count, 5, DateTime.Parse("01/01/" + ano), DateTime.Parse("31/12/" + ano + " 23:59:59"), listaMunicipios)
 
 
         GridRel.DataBind()
