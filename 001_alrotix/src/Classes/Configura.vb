@@ -26,6 +26,7 @@ Public Class Configura
         If cDados.HasRows = True Then
             aDados.Load(cDados)
         End If
+        cDados.Close()
 
         Return aDados
     End Function

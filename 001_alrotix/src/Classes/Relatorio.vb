@@ -138,6 +138,7 @@ Public Class Relatorio
         If rd.HasRows Then
             dt.Load(rd)
         End If
+        rd.Close()
         Return dt
     End Function
 
@@ -1065,6 +1066,7 @@ Public Class Relatorio
         If rd.HasRows Then
             dt.Load(rd)
         End If
+        rd.Close()
 
         Return dt
     End Function
@@ -1107,6 +1109,7 @@ Public Class Relatorio
         If rd.HasRows Then
             dt.Load(rd)
         End If
+        rd.Close()
         Return dt
     End Function
 
