@@ -187,7 +187,7 @@ Public Class cl_pesquisa
             Sql.AppendLine(" AND ((Ocorrencia.TelefoneNM) = @nu_telefone) ")
         End If
 
-        If cod_ocorrencia.Length > 1 Then
+        If cod_ocorrencia.Trim.Length > 0 Then
             Sql.AppendLine(" AND (Right(Ocorrencia.OcorrenciaID,4) = @cod_ocorrencia) ")
         End If
 
@@ -213,7 +213,7 @@ Public Class cl_pesquisa
             cmm.Parameters.Add("@nu_telefone", SqlDbType.VarChar).Value = nu_telefone.Trim
         End If
 
-        If cod_ocorrencia.Length > 1 Then
+        If cod_ocorrencia.Trim.Length > 0 Then
             cmm.Parameters.Add("@cod_ocorrencia", SqlDbType.BigInt).Value = Convert.ToInt64(cod_ocorrencia.Trim)
         End If
 
