@@ -65,18 +65,18 @@ Public Class Alterar_Senha
         Dim resultado = False
         Dim linkR = ConfigurationManager.ConnectionStrings("SQLConnectionString").ToString
         Using conR As New SqlClient.SqlConnection(linkR)
-        Session("OperadorID1") = Nothing
-        Dim sqlstring As String = " UPDATE OPERADORESDADOS SET LOGADO = 0, OPERADOR_RAMAL=NULL WHERE OPERADORID = @USUARIOID  DELETE FROM OPERADORESLOGADOS WHERE OPERADORID =  @USUARIOID  UPDATE  OPERADORESLOGS SET LOGSAIDT = @DATAPARAM  WHERE OPERADORID = @USUARIOID AND MOVIMENTACAODTHR =(SELECT  TOP 1 MOVIMENTACAODTHR FROM OPERADORESLOGS WHERE OPERADORID = @USUARIOID ORDER BY MOVIMENTACAODTHR DESC) "
-        Using sqlupClass As New SqlCommand(sqlstring, conR) With {.CommandType = CommandType.Text}
-        Dim data_executa = DateTime.Now
-        sqlupClass.Parameters.Add(New SqlParameter("@USUARIOID", usuarioID))
-        sqlupClass.Parameters.Add(New SqlParameter("@DATAPARAM", data_executa))
-        conR.Open()
-        Dim numero = sqlupClass.ExecuteNonQuery()
-        If numero = 1 Then
-            resultado = True
-        End If
-        End Using
+            Session("OperadorID1") = Nothing
+            Dim sqlstring As String = " UPDATE OPERADORESDADOS SET LOGADO = 0, OPERADOR_RAMAL=NULL WHERE OPERADORID = @USUARIOID  DELETE FROM OPERADORESLOGADOS WHERE OPERADORID =  @USUARIOID  UPDATE  OPERADORESLOGS SET LOGSAIDT = @DATAPARAM  WHERE OPERADORID = @USUARIOID AND MOVIMENTACAODTHR =(SELECT  TOP 1 MOVIMENTACAODTHR FROM OPERADORESLOGS WHERE OPERADORID = @USUARIOID ORDER BY MOVIMENTACAODTHR DESC) "
+            Using sqlupClass As New SqlCommand(sqlstring, conR) With {.CommandType = CommandType.Text}
+                Dim data_executa = DateTime.Now
+                sqlupClass.Parameters.Add(New SqlParameter("@USUARIOID", usuarioID))
+                sqlupClass.Parameters.Add(New SqlParameter("@DATAPARAM", data_executa))
+                conR.Open()
+                Dim numero = sqlupClass.ExecuteNonQuery()
+                If numero = 1 Then
+                    resultado = True
+                End If
+            End Using
         End Using
 
         Return resultado

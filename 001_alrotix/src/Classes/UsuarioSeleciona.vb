@@ -51,18 +51,18 @@ Public Class UsuarioSeleciona
                 " FROM OperadoresDados (nolock) WHERE OperadoresDados.OperadorID= @usuarioId"
         CnDados = Conexao.AbreConexao
         Try
-        cmdPesquisa = New SqlCommand(sSQL, CnDados)
-        cmdPesquisa.CommandType = CommandType.Text
-        cmdPesquisa.Parameters.Add("@usuarioId", SqlDbType.Int)
-        ' A text that is not an integer makes Convert.ToInt32 throw. Nothing converts to 0.
-        cmdPesquisa.Parameters("@usuarioId").Value = Convert.ToInt32(usuarioID)
-        cDados = cmdPesquisa.ExecuteReader(CommandBehavior.CloseConnection)
-        aDados = New DataTable
-        aDados.Columns.Add("OperadorApelido")
-        If cDados.HasRows = True Then
-            aDados.Load(cDados)
-        End If
-        Return aDados
+            cmdPesquisa = New SqlCommand(sSQL, CnDados)
+            cmdPesquisa.CommandType = CommandType.Text
+            cmdPesquisa.Parameters.Add("@usuarioId", SqlDbType.Int)
+            ' A text that is not an integer makes Convert.ToInt32 throw. Nothing converts to 0.
+            cmdPesquisa.Parameters("@usuarioId").Value = Convert.ToInt32(usuarioID)
+            cDados = cmdPesquisa.ExecuteReader(CommandBehavior.CloseConnection)
+            aDados = New DataTable
+            aDados.Columns.Add("OperadorApelido")
+            If cDados.HasRows = True Then
+                aDados.Load(cDados)
+            End If
+            Return aDados
         Finally
             CnDados.Close()
         End Try
