@@ -35,8 +35,6 @@ Public Class acesso_dados_crsamu
             ' Runs on success and on failure, so the connection is closed in both cases.
             command.Connection.Close()
         End Try
-        ' Failures are passed on to the caller from the Catch block.
-        Return Nothing
     End Function
 
     Public Shared Function ExecuteNoneQuery(command As DbCommand) As Integer
