@@ -15,8 +15,9 @@ Public Class cl_motivo_ocorrencia
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE MotivoDS LIKE '%" & filtro & "%' AND MOTIVOID<>96) AS tb" &
+        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE MotivoDS LIKE '%' + @filtro + '%' AND MOTIVOID<>96) AS tb" &
                              " WHERE tb.row >= " & nlinha & " order by MotivoDS asc"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -24,7 +25,8 @@ Public Class cl_motivo_ocorrencia
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE MotivoDS LIKE '%" & filtro & "%' AND MOTIVOID<>96) AS tb"
+        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE MotivoDS LIKE '%' + @filtro + '%' AND MOTIVOID<>96) AS tb"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -40,7 +42,10 @@ Public Class cl_motivo_ocorrencia
     Public Shared Function atualizaregistro(x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String, codtipo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "UPDATE Motivo SET MotivoDS = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & ", TipoID = @codtipo  WHERE MotivoID =" & x
+        objcmd.CommandText = "UPDATE Motivo SET MotivoDS = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & ", TipoID = @codtipo  WHERE MotivoID =@x"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@x", x)
         Dim objparam As Data.Common.DbParameter = objcmd.CreateParameter()
         objparam.ParameterName = "@codtipo" : objparam.Value = codtipo : objcmd.Parameters.Add(objparam)
 
@@ -49,7 +54,10 @@ Public Class cl_motivo_ocorrencia
     Public Shared Function insereregistro(descricao As String, regativo As String, codtipo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "INSERT INTO Motivo (MotivoDS, RegAtivo, AtivacaoDT, TipoID) VALUES ('" & descricao & "', '" & regativo & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', " & codtipo & ")"
+        objcmd.CommandText = "INSERT INTO Motivo (MotivoDS, RegAtivo, AtivacaoDT, TipoID) VALUES (@descricao, @regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', @codtipo)"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regativo", regativo)
+        ro.AdicionaParametro(objcmd, "@codtipo", codtipo)
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 
@@ -76,15 +84,19 @@ Public Class cl_municipio
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL(strUF).ToString + " where UF = '" & strUF & "' and  Municipio LIKE '%" & filtro & "%') AS tb" &
+        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL(strUF).ToString + " where UF = @uf and  Municipio LIKE '%' + @filtro + '%') AS tb" &
                              " WHERE tb.row >= " & nlinha & " order by Municipio asc"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
+        ro.AdicionaParametro(objcmd, "@uf", strUF)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
     Public Shared Function intBuscaTotalRegistros(ByVal filtro As String, ByVal nlinha As Int32, ByVal strUF As String) As DataTable
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL(strUF).ToString + " where UF = '" & strUF & "' and  Municipio LIKE '%" & filtro & "%') AS tb"
+        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL(strUF).ToString + " where UF = @uf and  Municipio LIKE '%' + @filtro + '%') AS tb"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
+        ro.AdicionaParametro(objcmd, "@uf", strUF)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -108,7 +120,10 @@ Public Class cl_municipio
     Public Shared Function atualizaregistro(x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "UPDATE TBS_Municipios_IBGE SET Municipio = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE Cod_Municipio =" & x
+        objcmd.CommandText = "UPDATE TBS_Municipios_IBGE SET Municipio = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE Cod_Municipio =@x"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@x", x)
 
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
@@ -116,7 +131,11 @@ Public Class cl_municipio
     Public Shared Function insereregistro(descricao As String, regativo As String, codigo_municipio As String, ByVal strUF As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "INSERT INTO TBS_Municipios_IBGE (Cod_Municipio, Municipio, UF, RegAtivo, AtivacaoDT) VALUES ('" & codigo_municipio & "', '" & descricao & "', '" & strUF & "','" & regativo & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        objcmd.CommandText = "INSERT INTO TBS_Municipios_IBGE (Cod_Municipio, Municipio, UF, RegAtivo, AtivacaoDT) VALUES (@codigo_municipio, @descricao, @strUF,@regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        ro.AdicionaParametro(objcmd, "@codigo_municipio", codigo_municipio)
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@strUF", strUF)
+        ro.AdicionaParametro(objcmd, "@regativo", regativo)
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 End Class
@@ -132,8 +151,9 @@ Public Class cl_noticia
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE NOTICIADS LIKE '%" & filtro & "%') AS tb" &
+        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE NOTICIADS LIKE '%' + @filtro + '%') AS tb" &
                              " WHERE tb.row >= " & nlinha & " order by NOTICIADS asc"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -141,7 +161,8 @@ Public Class cl_noticia
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE NOTICIADS LIKE '%" & filtro & "%') AS tb"
+        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE NOTICIADS LIKE '%' + @filtro + '%') AS tb"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -157,14 +178,23 @@ Public Class cl_noticia
     Public Shared Function atualizaregistro(x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String, titulo As String, fonte As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "UPDATE NOTICIA SET NOTICIADS = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & ", TITULODS = '" & titulo & "', FONTEDS='" & fonte & "', DTHR = GETDATE()  WHERE NOTICIACOD =" & x
+        objcmd.CommandText = "UPDATE NOTICIA SET NOTICIADS = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & ", TITULODS = @titulo, FONTEDS=@fonte, DTHR = GETDATE()  WHERE NOTICIACOD =@x"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@titulo", titulo)
+        ro.AdicionaParametro(objcmd, "@fonte", fonte)
+        ro.AdicionaParametro(objcmd, "@x", x)
 
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
     Public Shared Function insereregistro(descricao As String, regativo As String, titulo As String, fonte As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "INSERT INTO NOTICIA (TITULODS, FONTEDS, NOTICIADS, RegAtivo, AtivacaoDT, DTHR, NOTICIATP) VALUES ('" & titulo & "', '" & fonte & "','" & descricao & "', '" & regativo & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', GETDATE(), 0)"
+        objcmd.CommandText = "INSERT INTO NOTICIA (TITULODS, FONTEDS, NOTICIADS, RegAtivo, AtivacaoDT, DTHR, NOTICIATP) VALUES (@titulo, @fonte,@descricao, @regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', GETDATE(), 0)"
+        ro.AdicionaParametro(objcmd, "@titulo", titulo)
+        ro.AdicionaParametro(objcmd, "@fonte", fonte)
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regativo", regativo)
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 
@@ -181,8 +211,9 @@ Public Class cl_operador_sistema
 
     Public Shared Function busca_operador(ByVal filtro As String, ByVal nlinha As Int32) As DataTable
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
-        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE OperadorNM LIKE '%" & filtro & "%' AND OPERADORID NOT IN(91,93,94,98,99)) AS tb" &
+        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE OperadorNM LIKE '%' + @filtro + '%' AND OPERADORID NOT IN(91,93,94,98,99)) AS tb" &
                              " WHERE tb.row >= " & nlinha & " order by OperadorNM asc"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -190,7 +221,8 @@ Public Class cl_operador_sistema
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE OperadorNM LIKE '%" & filtro & "%' AND OPERADORID NOT IN(91,93,94,98,99)) AS tb"
+        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE OperadorNM LIKE '%' + @filtro + '%' AND OPERADORID NOT IN(91,93,94,98,99)) AS tb"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -214,20 +246,37 @@ Public Class cl_operador_sistema
 
     Public Shared Function ro_Atualiza_Operador(ByVal operadorID As String, ByVal operadorNM As String, ByVal operadorApelido As String, ByVal profissionalTP As String, ByVal registroDT As String, ByVal perfilID As String, ByVal acessoTP As String, ByVal regAtivo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
-        objcmd.CommandText = "Update OperadoresDados Set OperadorNM= '" & operadorNM & "', OperadorApelido='" & operadorApelido & "', ProfisionalTP='" & profissionalTP & "', RegistroDT='" & registroDT & "', RegAtivo='" & regAtivo & "', PerfilCod=" & perfilID & ", AcessoTP=" & acessoTP & " where OperadorID=" & operadorID
+        objcmd.CommandText = "Update OperadoresDados Set OperadorNM= @operadorNM, OperadorApelido=@operadorApelido, ProfisionalTP=@profissionalTP, RegistroDT=@registroDT, RegAtivo=@regAtivo, PerfilCod=@perfilID, AcessoTP=@acessoTP where OperadorID=@operadorID"
+        ro.AdicionaParametro(objcmd, "@operadorNM", operadorNM)
+        ro.AdicionaParametro(objcmd, "@operadorApelido", operadorApelido)
+        ro.AdicionaParametro(objcmd, "@profissionalTP", profissionalTP)
+        ro.AdicionaParametro(objcmd, "@registroDT", registroDT)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@perfilID", perfilID)
+        ro.AdicionaParametro(objcmd, "@acessoTP", acessoTP)
+        ro.AdicionaParametro(objcmd, "@operadorID", operadorID)
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 
     Public Shared Function ro_Insere_Operador(ByVal operadorNM As String, ByVal operadorApelido As String, ByVal profissionalTP As String, ByVal registroDT As String, ByVal perfilID As String, ByVal acessoTP As String, ByVal strSenha As String, ByVal regAtivo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
-        objcmd.CommandText = "Insert into OperadoresDados(OperadorNM,OperadorApelido,ProfisionalTP,Senha,Logado,RegistroDT,RegAtivo,PerfilCod,AcessoTP) values('" & operadorNM & "','" & operadorApelido & "','" & profissionalTP & "','" & strSenha & "',0,'" & registroDT & "','" & regAtivo & "'," & perfilID & "," & acessoTP & ")"
+        objcmd.CommandText = "Insert into OperadoresDados(OperadorNM,OperadorApelido,ProfisionalTP,Senha,Logado,RegistroDT,RegAtivo,PerfilCod,AcessoTP) values(@operadorNM,@operadorApelido,@profissionalTP,@strSenha,0,@registroDT,@regAtivo,@perfilID,@acessoTP)"
+        ro.AdicionaParametro(objcmd, "@operadorNM", operadorNM)
+        ro.AdicionaParametro(objcmd, "@operadorApelido", operadorApelido)
+        ro.AdicionaParametro(objcmd, "@profissionalTP", profissionalTP)
+        ro.AdicionaParametro(objcmd, "@strSenha", strSenha)
+        ro.AdicionaParametro(objcmd, "@registroDT", registroDT)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@perfilID", perfilID)
+        ro.AdicionaParametro(objcmd, "@acessoTP", acessoTP)
 
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 
     Public Shared Function Verifica_Existe(ByVal apelidoNM As String) As DataTable
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
-        objcmd.CommandText = "SELECT * From operadoresdados where  operadorapelido = '" & apelidoNM & "'"
+        objcmd.CommandText = "SELECT * From operadoresdados where  operadorapelido = @apelidoNM"
+        ro.AdicionaParametro(objcmd, "@apelidoNM", apelidoNM)
 
         Return (Acesso_Dados.ExecuteReader(objcmd))
     End Function
@@ -250,8 +299,9 @@ Public Class cl_origem_ligacao
     Public Shared Function busca_origem_ligacao(ByVal filtro As String, ByVal nlinha As Int32) As DataTable
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE OrigemOcoDS LIKE '%" & filtro & "%') AS tb" &
+        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE OrigemOcoDS LIKE '%' + @filtro + '%') AS tb" &
                              " WHERE tb.row >= " & nlinha & " order by OrigemOcoDS asc"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -259,7 +309,8 @@ Public Class cl_origem_ligacao
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE OrigemOcoDS LIKE '%" & filtro & "%') AS tb"
+        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE OrigemOcoDS LIKE '%' + @filtro + '%') AS tb"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -275,14 +326,19 @@ Public Class cl_origem_ligacao
     Public Shared Function atualizaregistro(x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "UPDATE OrigemOco SET OrigemOcoDS = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE OrigemOcoCOD =" & x
+        objcmd.CommandText = "UPDATE OrigemOco SET OrigemOcoDS = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE OrigemOcoCOD =@x"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@x", x)
 
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
     Public Shared Function insereregistro(descricao As String, regativo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "INSERT INTO OrigemOco (OrigemOcoDS, RegAtivo, AtivacaoDT) VALUES ('" & descricao & "', '" & regativo & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        objcmd.CommandText = "INSERT INTO OrigemOco (OrigemOcoDS, RegAtivo, AtivacaoDT) VALUES (@descricao, @regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regativo", regativo)
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 End Class
@@ -298,8 +354,9 @@ Public Class cl_perfil
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE PERFILNM LIKE '%" & filtro & "%') AS tb" &
+        objcmd.CommandText = "SELECT TOP " & cl_geral.intNumeroRegistroPagina().Rows(0)("VALOR") & " tb.* FROM ( " + strSQL.ToString + " WHERE PERFILNM LIKE '%' + @filtro + '%') AS tb" &
                              " WHERE tb.row >= " & nlinha & " order by PERFILNM asc"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -307,7 +364,8 @@ Public Class cl_perfil
 
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE PERFILNM LIKE '%" & filtro & "%') AS tb"
+        objcmd.CommandText = "SELECT count(*) as valor  FROM ( " + strSQL.ToString + " WHERE PERFILNM LIKE '%' + @filtro + '%') AS tb"
+        ro.AdicionaParametro(objcmd, "@filtro", filtro)
         Return Acesso_Dados.ExecuteReader(objcmd)
     End Function
 
@@ -323,14 +381,19 @@ Public Class cl_perfil
     Public Shared Function atualizaregistro(x As String, descricao As String, regAtivo As String, ativacaoDT As String, inativacaoDT As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "UPDATE CA_Perfil SET PERFILNM = '" & descricao & "',RegAtivo='" & regAtivo & "', AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE PERFILCOD =" & x
+        objcmd.CommandText = "UPDATE CA_Perfil SET PERFILNM = @descricao,RegAtivo=@regAtivo, AtivacaoDT=" & ativacaoDT & ",InativacaoDT = " & inativacaoDT & "  WHERE PERFILCOD =@x"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regAtivo", regAtivo)
+        ro.AdicionaParametro(objcmd, "@x", x)
 
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
     Public Shared Function insereregistro(descricao As String, regativo As String) As Int32
         Dim objcmd As Data.common.DbCommand = Acesso_Dados.CreateCommand()
 
-        objcmd.CommandText = "INSERT INTO CA_Perfil (PERFILNM, RegAtivo, AtivacaoDT) VALUES ('" & descricao & "', '" & regativo & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        objcmd.CommandText = "INSERT INTO CA_Perfil (PERFILNM, RegAtivo, AtivacaoDT) VALUES (@descricao, @regativo, '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "')"
+        ro.AdicionaParametro(objcmd, "@descricao", descricao)
+        ro.AdicionaParametro(objcmd, "@regativo", regativo)
         Return (Acesso_Dados.ExecuteNoneQuery(objcmd))
     End Function
 

@@ -23,9 +23,12 @@ Public Class CadastrosTests
         Next
     End Sub
 
-    ''' <summary>Eight characters, unique to the run: the rows a test makes start with it.</summary>
+    ''' <summary>
+    ''' Eight characters, unique to the run and ending in an apostrophe, as names such as
+    ''' "Olho d'Água" have: the rows a test makes start with it.
+    ''' </summary>
     Private Function Prefixo(tabela As String, coluna As String) As String
-        Dim p = "T" & sorteio.Next(&H1000000, &HFFFFFFF).ToString("X")
+        Dim p = "T" & sorteio.Next(&H100000, &HFFFFFF).ToString("X") & "'"
         limpeza.Add(Tuple.Create("DELETE FROM " & tabela & " WHERE " & coluna & " LIKE @p + '%'", p))
         Return p
     End Function
@@ -208,10 +211,10 @@ Public Class CadastrosTests
         Assert.Equal(id, lista.Rows(0)("OperadorID").ToString)
         Assert.Equal("TARM", lista.Rows(0)("PROFISSIONALTP"))
         Assert.Equal(1, CInt(cl_operador_sistema.intBuscaTotalRegistros(apelido.ToUpper, 0).Rows(0)("valor")))
-        Assert.Equal(1, cl_operador_sistema.ro_Atualiza_Operador(id, "NOVO " & apelido, apelido, "MEDICO", "2024-01-15T08:30:00", "1", "1", "1"))
+        Assert.Equal(1, cl_operador_sistema.ro_Atualiza_Operador(id, "NOVO D'" & apelido, apelido & "'", "MEDICO", "2024-01-15T08:30:00", "1", "1", "1"))
         Dim linha = cl_operador_sistema.ro_Info_Operador(id).Rows(0)
-        Assert.Equal({"NOVO " & apelido, "MEDICO", "1"}, {linha("OperadorNM"), linha("ProfisionalTP"), linha("AcessoTP")}.Select(Function(v) v.ToString))
-        Assert.Equal(id, cl_operador_sistema.Verifica_Existe(apelido).Rows(0)("OperadorID").ToString)
+        Assert.Equal({"NOVO D'" & apelido, "MEDICO", "1"}, {linha("OperadorNM"), linha("ProfisionalTP"), linha("AcessoTP")}.Select(Function(v) v.ToString))
+        Assert.Equal(id, cl_operador_sistema.Verifica_Existe(apelido & "'").Rows(0)("OperadorID").ToString)
         Assert.Contains("ADMINISTRADOR", Valores(cl_operador_sistema.ro_Cadastro_Lista_Perfil(), "PERFILNM"))
         Dim tipos = Valores(cl_operador_sistema.ro_Cadastro_Lista_Tipo_Profissional(), "ProfissionalTP")
         Assert.Contains("MEDICO", tipos)
