@@ -3,7 +3,9 @@ Partial Public Class [Default]
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If Request.QueryString("operadorID1") Is Nothing OrElse Request.QueryString("operadorID1").Trim = "" Then
+        ' The handoff opens the monitor only for the operator this session signed in as.
+        If Request.QueryString("operadorID1") Is Nothing OrElse Request.QueryString("operadorID1").Trim = "" OrElse
+            Request.QueryString("operadorID1").Trim <> CStr(Session("OperadorID1")) OrElse Not usuario_situacao.validaLoginUnico(CStr(Session("OperadorID1"))) Then
             Response.Redirect("~/login.aspx")
         Else
             Session("operadorID1") = Request.QueryString("operadorID1").Trim

@@ -47,11 +47,15 @@ Public Class MonitoramentoTests
     End Sub
 
     <Fact>
-    Public Sub Default_entrega_a_sessao_ao_monitor_e_sem_operador_vai_ao_login()
+    Public Sub Default_abre_o_monitor_do_operador_da_sessao_e_os_demais_vao_ao_login()
+        Operadores.Entra(nav, apelido)
         nav.Abre("Monitoramento/Default.aspx?operadorID1=" & operadorID)
         Assert.EndsWith("/Monitoramento/monitor.aspx", nav.Url)
         Dim outro As New Navegador()
         outro.Abre("Monitoramento/Default.aspx")
+        Assert.EndsWith("/login.aspx", outro.Url, StringComparison.OrdinalIgnoreCase)
+        ' An operator id alone, without signing in, is no session.
+        outro.Abre("Monitoramento/Default.aspx?operadorID1=" & operadorID)
         Assert.EndsWith("/login.aspx", outro.Url, StringComparison.OrdinalIgnoreCase)
         outro.Abre("Monitoramento/monitor.aspx")
         Assert.EndsWith("/login.aspx", outro.Url, StringComparison.OrdinalIgnoreCase)
