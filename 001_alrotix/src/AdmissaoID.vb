@@ -1,22 +1,21 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The connection, adapter, dataset and command are module-level. Every caller in the process
-''' shares them.
+''' Each call makes its own connection, adapter, dataset and command, so concurrent requests do
+''' not share them.
 ''' </summary>
 Module AdmissaoID
-
-    Private strsql As String
-    Private objConn As New SqlConnection(Conexao.strconexao())
-    Private da As New SqlDataAdapter(strsql, objConn)
-    Private ds As New DataSet
-    Private objCmd As New SqlCommand
 
     ''' <summary>
     ''' The ID is two year digits, the day of the year plus 400, a four-digit sequence and a check
     ''' digit. For example, day 9 with sequence 7 gives "409" and "0007".
     ''' </summary>
     Public Function GeraAdmissaoID(Unidade) As String
+        Dim strsql As String
+        Dim objConn As New SqlConnection(Conexao.strconexao())
+        Dim da As New SqlDataAdapter(strsql, objConn)
+        Dim ds As New DataSet
+        Dim objCmd As New SqlCommand
         Try
             'Ano
             Dim Ano As String : Ano = Mid(Year(Now), 3, 2)
@@ -44,12 +43,14 @@ Module AdmissaoID
 
             'Updata paramentro admissao sequencial
             objConn.Open()
-            strsql = "UPDATE OBS_PARAMETROS SET ADMISSAOSEQ = " & Incremento + 1 & " WHERE UNICODUNID = @unidade"
+            ' Only the sequence that was read is moved on; when another request took it first,
+            ' no row changes and the generation starts again.
+            strsql = "UPDATE OBS_PARAMETROS SET ADMISSAOSEQ = " & Incremento + 1 & " WHERE UNICODUNID = @unidade AND ADMISSAOSEQ = " & Incremento
             objCmd.Connection = objConn
             objCmd.CommandText = strsql
             objCmd.Parameters.Clear()
             objCmd.Parameters.AddWithValue("@unidade", Unidade)
-            objCmd.ExecuteNonQuery()
+            If objCmd.ExecuteNonQuery() = 0 Then Return GeraAdmissaoID(Unidade)
             objConn.Close()
 
             ' Keeps only the last four digits: 7 becomes "0007" and 12345 becomes "2345".
@@ -60,6 +61,7 @@ Module AdmissaoID
             Return Ano & DiaAno & intGerador & DV
 
         Catch
+            Throw
         Finally
             ds.Clear()
             objConn.Close()

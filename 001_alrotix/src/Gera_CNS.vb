@@ -55,12 +55,14 @@ Module Gera_CNS
             Max = ds.Tables("TAS").Rows(0)("CNSSEQ")
             Cod_Tipo_Terc = ds.Tables("TAS").Rows(0)("NTAS")
             ds.Tables("TAS").Clear()
-            SQL = "UPDATE OBS_TAS SET CNSSEQ = '" & Right("0000000" & (Max + 1), 7) & "' WHERE UNICODUNID = @UNICODUNID"
+            SQL = "UPDATE OBS_TAS SET CNSSEQ = '" & Right("0000000" & (Max + 1), 7) & "' WHERE UNICODUNID = @UNICODUNID AND CNSSEQ = @CNSSEQ"
             cn.Open()
             cl.Connection = cn
             cl.CommandText = SQL
             cl.Parameters.AddWithValue("@UNICODUNID", UNICODUNID)
-            cl.ExecuteNonQuery()
+            cl.Parameters.AddWithValue("@CNSSEQ", Max)
+            ' No row changes when another request took this sequence first: start again.
+            If cl.ExecuteNonQuery() = 0 Then Return CalcNumero(UNICODUNID, CNSTP)
             If CNSTP = 0 Then
                 CNSP = "9" & Cod_Tipo_Terc & Max
             Else
@@ -73,6 +75,7 @@ Module Gera_CNS
                 CalcNumero = CNSP & CNS
             End If
         Catch
+            Throw
         Finally
             da.Dispose()
             ds.Dispose()

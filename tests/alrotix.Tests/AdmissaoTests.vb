@@ -109,6 +109,8 @@ Public Class AdmissaoTests
         Assert.Equal("False", AdmissaoID.AdmissaoDV("24409000A", unidade))
 
         Dim dia = Date.Now.ToString("yy") & (Date.Now.DayOfYear + 399).ToString
+        ' A unit with no sequence row gets an error, not an empty id.
+        Assert.ThrowsAny(Of Exception)(Function() AdmissaoID.GeraAdmissaoID(unidade))
         Banco.Executa("INSERT INTO OBS_PARAMETROS (UNICODUNID, ADMISSAOSEQ) VALUES (@u, 7)", "@u", unidade)
         Dim id = AdmissaoID.GeraAdmissaoID(unidade)
         Assert.Equal(dia & "0007" & AdmissaoID.AdmissaoDV(dia & "0007", unidade), id)
@@ -137,6 +139,7 @@ Public Class AdmissaoTests
 
     <Fact>
     Public Sub CalcNumero_avanca_so_a_sequencia_da_unidade_e_ConvertCNS_passa_a_tipo_8()
+        Assert.ThrowsAny(Of Exception)(Function() Gera_CNS.CalcNumero(unidade, 0))
         Banco.Executa("INSERT INTO OBS_TAS (UNICODUNID, CNSSEQ, NTAS) VALUES (@u, '0000012', '123456') INSERT INTO OBS_TAS (UNICODUNID, CNSSEQ, NTAS) VALUES (@u + 1, '0000500', '654321')", "@u", unidade)
         ' 9*15 + 1*14 + 2*13 + 3*12 + 4*11 + 5*10 + 6*9 + 1*3 + 2*2 = 366: digit 8, as above.
         Assert.Equal("912345600000128", Gera_CNS.CalcNumero(unidade, 0))
