@@ -1142,12 +1142,13 @@ Public Class ocorrencia
                     .Parameters.Add("@RegistroDT", SqlDbType.DateTime).Value = agora
                     .Connection = conn
                     Try
-                        .ExecuteReader()
+                        .ExecuteNonQuery()
                     Catch ex As Exception
                         Throw ex
                     End Try
                 Next
             Catch ex As Exception
+                Throw ex
             Finally
                 dt.Clear()
                 conn.Close()

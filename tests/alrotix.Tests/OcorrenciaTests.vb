@@ -102,11 +102,8 @@ Public Class OcorrenciaTests
         Dim id = Aberta()
         Dim medico = Operadores.Cria("MEDICO", 0), medicoID = Operadores.UltimoID
         Dim vitimas = {Ocorrencias.CriaVitima(id, "M", 30), Ocorrencias.CriaVitima(id, "F", 8)}
-        ' Both victims read by the doctor and never forwarded: stuck.
-        For Each vitima In vitimas
-            Banco.Executa("INSERT INTO PosicaoOcorrencias (OcorrenciaID, VitimaID, OrigemDTHR, LeituraDTHR, OperadorOrigem, OperadorDestino, OperadorID, RegistroDT) VALUES (@o, @v, @d, @d, 1, @m, @m, @d)",
-                          "@o", id, "@v", vitima, "@d", Date.Now.AddMinutes(-20), "@m", medicoID)
-        Next
+        ' Both victims placed with the doctor, read and never forwarded: stuck.
+        ocorrencia.Reg_PosicaoOcorrencia(id.ToString, medicoID.ToString)
 
         Operadores.Entra(nav, apelido)
         nav.Abre("CorrigeFila.aspx?ocoId=" & id)
