@@ -225,6 +225,11 @@ Public Class RelatoriosTests
         Assert.Equal(30, valores.Length)
         Assert.Equal({"2", "3m00s"}, valores.Skip(26).Take(2).ToArray())
         Assert.Equal("", valores(24))
+        ' The quoted list the other reports take counts the same.
+        Using rd = Classes.Relatorio.celReader(dia.Day, dia.Month, dia, dia.AddDays(1), 1, 8, "'" & mun & "'", False)
+            rd.Read()
+            Assert.Equal(2, CInt(rd("Qtd")))
+        End Using
 
         Exporta("10_Qt", "10_T", "3m00s")
     End Sub
@@ -275,6 +280,8 @@ Public Class RelatoriosTests
         Assert.Equal(2, linhas.Count)
         Assert.Equal({id.ToString, t0.ToString("dd/MM/yyyy HH:mm:ss"), t0.AddMinutes(1).ToString("dd/MM/yyyy HH:mm:ss")}, linhas(1).Take(3).ToArray())
         Assert.Equal(t0.AddMinutes(6).ToString("dd/MM/yyyy HH:mm:ss"), linhas(1)(Array.IndexOf(linhas(0), "Chegada ao Local")))
+        ' The quoted list the other reports take finds both of the day.
+        Assert.Equal(2, Classes.Relatorio.TempoRespostaOcorrencia(1, t0.Date, t0.Date.AddDays(1), "'" & mun & "', '" & mun & "'", "").Rows.Count)
     End Sub
 
     <Fact>

@@ -901,9 +901,9 @@ Public Class Relatorio
         Else
             sqlQ.AppendLine(" WHERE     (TEMPO_RESP_ITENS.COD_EVENTO_INICIO IN (" & t1 & ") OR TEMPO_RESP_ITENS.COD_EVENTO_FIM IN (" & t2 & ")) AND (DATEPART(DAY, TEMPO_RESPOSTA.DT_INICIO) = " & contador & " AND (DATEPART(MONTH, TEMPO_RESPOSTA.DT_INICIO)) = " & mes & " AND TEMPO_RESP_ITENS.ATIVO IN (" & itemAtivo & ")) ")
         End If
-        ' municipioIn is a String compared with 0, so VB compares it as a number; '0' skips the
-        ' municipality filter.
-        If municipioIn <> 0 Then
+        ' As in the other reports, the filter is added only when the list has more than one
+        ' character, so '0' (TODOS) and an empty list skip it.
+        If municipioIn.Length > 1 Then
             sqlQ.AppendLine(" AND Ocorrencia.MunicipioID IN (" & ListaNumerica(municipioIn) & ")")
         End If
 
@@ -1020,9 +1020,9 @@ Public Class Relatorio
         sqlQuery.Append(" FROM TEMPO_RESP_ITENS INNER JOIN ")
         sqlQuery.Append(" TEMPO_RESPOSTA ON TEMPO_RESP_ITENS.COD_TEMPO_RESP = TEMPO_RESPOSTA.COD_TEMPO_RESP ")
 
-        ' Ocorrencia is joined only for the municipality filter; '0' leaves out both the join and
-        ' the filter.
-        If municipiosIN <> 0 Then
+        ' Ocorrencia is joined only for the municipality filter; a list of one character or none
+        ' ('0' for TODOS) leaves out both the join and the filter.
+        If municipiosIN.Length > 1 Then
             sqlQuery.AppendLine(" INNER JOIN Ocorrencia ON Ocorrencia.OcorrenciaID = TEMPO_RESPOSTA.OCORRENCIA_ID ")
         End If
 
@@ -1030,7 +1030,7 @@ Public Class Relatorio
         ' @dataFinal drops out on its own, and the occurrence then shows NULL for that stage.
         sqlQuery.Append(" WHERE (TEMPO_RESP_ITENS.DT_INICIO_EVENTO  >= @dataInicial) AND (TEMPO_RESP_ITENS.DT_FINAL_EVENTO  <= @dataFinal) ")
         sqlQuery.Append(" AND TEMPO_RESPOSTA.ATIVO = 1 ")
-        If municipiosIN <> 0 Then
+        If municipiosIN.Length > 1 Then
             sqlQuery.AppendLine(" AND Ocorrencia.MunicipioID IN (" & ListaNumerica(municipiosIN) & ") ")
         End If
 
