@@ -169,8 +169,10 @@ Public Class manut
         sbInsert.AppendLine("   @agora FROM PosicaoOcorrencias WHERE OcorrenciaID = @ocorrenciaID AND DestinoDTHR IS NULL AND LeituraDTHR IS NOT NULL")
 
         Dim cn As SqlConnection = Conexao.AbreConexao()
-        Dim comUpdate As New SqlCommand(sbUpdate.ToString, cn)
-        Dim comInsert As New SqlCommand(sbInsert.ToString, cn)
+        ' One transaction: a failure of either statement leaves the queue as it was.
+        Dim tr As SqlTransaction = cn.BeginTransaction()
+        Dim comUpdate As New SqlCommand(sbUpdate.ToString, cn, tr)
+        Dim comInsert As New SqlCommand(sbInsert.ToString, cn, tr)
 
         comUpdate.CommandType = CommandType.Text
         comUpdate.Parameters.Add("@ocorrenciaId", SqlDbType.BigInt).Value = ocorrenciaId
@@ -184,9 +186,11 @@ Public Class manut
         Try
             comInsert.ExecuteNonQuery()
             comUpdate.ExecuteNonQuery()
+            tr.Commit()
 
             Return True
         Catch ex As Exception
+            tr.Rollback()
             Return False
         Finally
             cn.Close()

@@ -33,7 +33,21 @@ public sealed class Session : IDisposable
 
     public void Dispose() => pg.Dispose();
 
-    public void Reset() { noCount = false; if (db != loginDb) Use(loginDb); }
+    public void Reset() { noCount = false; if (transaction != 0) Run("ROLLBACK"); transaction = 0; if (db != loginDb) Use(loginDb); }
+
+    long transaction, transactions;
+
+    /// <summary>Transaction manager request: 5 begins, 7 commits and 8 rolls back the client's
+    /// transaction as a PostgreSQL transaction; others are accepted. Inside it a failed statement
+    /// undoes only itself (a savepoint), as in SQL Server.</summary>
+    public void Transaction(int request, TokenWriter tw)
+    {
+        if (request == 5) { Run("BEGIN"); tw.EnvTransaction(8, transaction = ++transactions); }
+        else if (request == 7 || request == 8) { Run(request == 7 ? "COMMIT" : "ROLLBACK"); tw.EnvTransaction((byte)(request + 2), transaction); transaction = 0; }
+        tw.Done(0, 0, 0);
+    }
+
+    void Run(string sql) { using var c = new NpgsqlCommand(sql, pg); c.ExecuteNonQuery(); }
 
     void Use(string database)
     {
@@ -292,7 +306,7 @@ public sealed class Session : IDisposable
             using (var c = new NpgsqlCommand("SELECT parameter_types::text[] FROM pg_prepared_statements WHERE name = 'tsql_probe'; DEALLOCATE tsql_probe", pg))
                 types = (string[])c.ExecuteScalar();
         }
-        catch (PostgresException) { return null; }
+        catch (PostgresException) { if (transaction != 0) Run("ROLLBACK TO SAVEPOINT tsql_statement"); return null; }
         if (types.Length != n || !types.Any(Zero)) return null;
         int k = 0;
         return Rewrite.Statement(Rewrite.Tokenize(sql), t => Subst(t, scope, () => Zero(types[k++]) ? "0" : "''"), db, Columns).Sql[0];
@@ -370,6 +384,7 @@ public sealed class Session : IDisposable
         affected = -1;
         try
         {
+            if (transaction != 0) Run("SAVEPOINT tsql_statement");
             using var cmd = new NpgsqlCommand(sql, pg);
             cmd.CommandTimeout = 0;
             using var r = cmd.ExecuteReader();
@@ -406,7 +421,7 @@ public sealed class Session : IDisposable
             affected = r.RecordsAffected;
             return last;
         }
-        catch (PostgresException e) { var x = Translate(e); x.PgState = e.SqlState; throw x; }
+        catch (PostgresException e) { if (transaction != 0) Run("ROLLBACK TO SAVEPOINT tsql_statement"); var x = Translate(e); x.PgState = e.SqlState; throw x; }
         catch (NpgsqlException e) { throw new SqlError(50000, e.Message); }
     }
 

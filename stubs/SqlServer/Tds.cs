@@ -70,6 +70,14 @@ public sealed class TokenWriter
         w.Write((byte)0xE3); w.Write((ushort)body.Length); w.Write(body.ToArray());
     }
 
+    /// <summary>ENVCHANGE 8 (begin: new descriptor), 9 (commit) or 10 (rollback: old descriptor).</summary>
+    public void EnvTransaction(byte type, long descriptor)
+    {
+        w.Write((byte)0xE3); w.Write((ushort)(1 + 1 + 8 + 1)); w.Write(type);
+        if (type == 8) { w.Write((byte)8); w.Write(descriptor); w.Write((byte)0); }
+        else { w.Write((byte)0); w.Write((byte)8); w.Write(descriptor); }
+    }
+
     public void EnvCollation()
     {
         w.Write((byte)0xE3); w.Write((ushort)(1 + 1 + 5 + 1));
@@ -233,7 +241,7 @@ public sealed class TdsConnection
                     case 0x01: Answer(status, tw => session.RunBatch(SqlBatchText(payload), null, tw)); break;
                     case 0x03: Answer(status, tw => Rpc(payload, tw)); break;
                     case 0x06: { var tw = new TokenWriter(); tw.Done(TokenWriter.DONE_ATTN, 0, 0); Send(0x04, tw.Buf.ToArray()); break; }
-                    case 0x0E: { var tw = new TokenWriter(); tw.Done(0, 0, 0); Send(0x04, tw.Buf.ToArray()); break; } // transaction manager: accepted, autocommit
+                    case 0x0E: Answer(status, tw => session.Transaction(BitConverter.ToUInt16(payload, BitConverter.ToInt32(payload, 0)), tw)); break; // transaction manager, after ALL_HEADERS
                     default: Log($"unsupported message type {type}"); return;
                 }
             }
