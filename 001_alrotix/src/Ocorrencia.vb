@@ -453,7 +453,7 @@ Public Class ocorrencia
                 If maxTempoTempo <= 6 Then
                     .Parameters.Add("@ATIVO", SqlDbType.Int)
                     .Parameters("@ATIVO").Value = isGrau.GRAU1
-                ElseIf maxTempoTempo = 8 Then
+                ElseIf maxTempoTempo <= 8 Then
                     .Parameters.Add("@ATIVO", SqlDbType.Int)
                     .Parameters("@ATIVO").Value = isGrau.GRAU2
                 ElseIf maxTempoTempo > 8 Then
@@ -630,7 +630,7 @@ Public Class ocorrencia
             .CommandType = CommandType.Text
             .Parameters.Add("@OCORRENCIA_ID", SqlDbType.BigInt)
             .Parameters("@OCORRENCIA_ID").Value = Ocorrencia
-            Return .ExecuteReader()
+            Return .ExecuteReader(CommandBehavior.CloseConnection)
         End With
 
     End Function
@@ -684,6 +684,7 @@ Public Class ocorrencia
                 result = True
             End If
 
+            conn.Close()
             Return result
 
         End With
@@ -716,6 +717,7 @@ Public Class ocorrencia
                 result = True
             End If
 
+            conn.Close()
             Return result
 
         End With
@@ -879,8 +881,11 @@ Public Class ocorrencia
         Dim NumeroOcoant As String = dt.Rows(0)("OcorrenciaID")
         NumeroOco = ""
         NumeroOco = Right("0000" & (Convert.ToInt64(NumeroOcoant) + 1).ToString, 4)
-        sqlCmd.CommandText = " Update  ParametrosGerais Set OcorrenciaID =" & (Convert.ToInt64(NumeroOcoant) + 1).ToString
-        Acesso_Dados.ExecuteNoneQuery(sqlCmd)
+        ' Only the number that was read is moved on; when another request took it first, no row
+        ' changes and the number is generated again.
+        sqlCmd.CommandText = " Update  ParametrosGerais Set OcorrenciaID =" & (Convert.ToInt64(NumeroOcoant) + 1).ToString & " WHERE OcorrenciaID = @anterior"
+        sqlCmd.Parameters.Add(New SqlParameter("@anterior", NumeroOcoant))
+        If Acesso_Dados.ExecuteNoneQuery(sqlCmd) = 0 Then Return GeraNumeroOcoUsuarioLogEntrada()
         'Gerar o numero da Ocorrencia
         Dim sAno As String = Mid(Year(Now), 3, 4)  'ano
         Dim sMes As String = Right("00" & Month(Now), 2)  'mes
@@ -1663,7 +1668,7 @@ Public Class ocorrencia
     Public Shared Function Confirma_Selecao_Oco(ByVal OcorrenciaID As String, ByVal usuarioID As String) As DataTable
         Dim cmd As DbCommand = Acesso_Dados.CreateCommand()
         cmd.CommandText = "select * from PosicaoOcorrencias where OcorrenciaID= @OcorrenciaID" & _
-        " and (destinoDTHR is null and LeituraDTHR is null) or (destinoDTHR is null and LeituraDTHR is not null and operadorid=@usuarioID)"
+        " and ((destinoDTHR is null and LeituraDTHR is null) or (destinoDTHR is null and LeituraDTHR is not null and operadorid=@usuarioID))"
         cmd.Parameters.Add(New SqlParameter("@OcorrenciaID", OcorrenciaID))
         cmd.Parameters.Add(New SqlParameter("@usuarioID", usuarioID))
 
@@ -1816,7 +1821,9 @@ Public Class ocorrencia
             .CommandType = CommandType.Text
             .Parameters.Add("@OcorrenciaID", SqlDbType.BigInt).Value = Convert.ToInt64(OcorrenciaID)
             .Parameters.Add("@VitimaID", SqlDbType.Int).Value = Convert.ToInt32(VitimaID)
-            .Parameters.Add("@DecisaoID", SqlDbType.Int).Value = Convert.ToInt32(DecisaoID)
+            If DecisaoID <> "" Then
+                .Parameters.Add("@DecisaoID", SqlDbType.Int).Value = Convert.ToInt32(DecisaoID)
+            End If
 
             If IsNumeric(DecisaoTecnicaID) Then
                 .Parameters.Add("@DecisaoTecnicaID", SqlDbType.Int).Value = Convert.ToInt32(DecisaoTecnicaID)
@@ -1837,6 +1844,7 @@ Public Class ocorrencia
             .Parameters.Add("@Tempo", SqlDbType.DateTime).Value = Format(Now, "yyyy/MM/dd HH:mm:ss")
 
             .ExecuteReader(CommandBehavior.CloseConnection)
+            conn.Close()
 
         End With
     End Sub
@@ -2025,6 +2033,7 @@ Public Class ocorrencia
             .Parameters.Add("@vitimaID", SqlDbType.Int).Value = Convert.ToInt32(vitimaID)
             .Parameters.Add("@ocorrenciaId", SqlDbType.BigInt).Value = Convert.ToInt64(ocorrenciaId)
             .ExecuteReader(CommandBehavior.CloseConnection)
+            conn.Close()
         End With
 
     End Sub
