@@ -67,8 +67,13 @@ Public Class R1ChamadasRecebidas
 
     Protected Sub bt_nenhum_municipio_Click(sender As Object, e As EventArgs)
         ' Reuses the date handler, which empties the selected list and reloads the available
-        ' municipalities for the dates.
+        ' municipalities for the dates. Without both dates it loads none, so the whole list comes
+        ' back as on the first load.
         tx_Data_TextChanged(sender, e)
+        If tx_dtInicial.Text = "" OrElse tx_dtFinal.Text = "" Then
+            box_municipio.DataSource = RelFiltro.CarregaMunicipios()
+            box_municipio.DataBind()
+        End If
     End Sub
 
     Protected Sub RelatorioPadrao()

@@ -99,6 +99,7 @@ Public Class R8TempoRespostaOcorrencia : Inherits System.Web.UI.Page
         End If
         tbGrid.Clear()
         lb_aviso.Visible = False
+        lb_periodo.Text = "Período de " & String.Format("{0:dd/MM/yyyy}", Convert.ToDateTime(dtInicio)) & " à " & String.Format("{0:dd/MM/yyyy}", Convert.ToDateTime(dtFinal)) & " - Gerado na data de " & String.Format("{0:dd/MM/yyyy HH:mm:ss}", Date.Now)
 
 
         Dim mun As String = dd_municipio.SelectedValue.ToString()

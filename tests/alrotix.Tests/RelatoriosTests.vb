@@ -139,6 +139,10 @@ Public Class RelatoriosTests
         Assert.Equal("3", linha(mes))
         Assert.Equal("3", linha.Last)
         Assert.Equal("TOTAL", Grade(nav.Html).Last.First)
+        ' Removing all with no dates gives every municipality back to the list.
+        nav.Clica("bt_todos_municipio")
+        nav.Clica("bt_nenhum_municipio")
+        Assert.Contains("<option value=""" & mun & """>TESTE RELATORIO 1", nav.Html)
 
         ' Search of three days for the municipality: one column a day.
         Filtra(dia, dia.AddDays(2), mun)
@@ -146,6 +150,12 @@ Public Class RelatoriosTests
         Assert.Equal({"MUNICÍPIO", "10", "11", "12", "TOTAL"}, Grade(nav.Html)(0))
         Assert.Equal({"TESTE RELATORIO 1", "2", "1", "0", "3"}, LinhaDe(nav.Html, "TESTE RELATORIO 1"))
         TotalEmNegrito(nav.Html, 3)
+
+        ' Under a year, from a month to the same month of the next year: each counts its own year.
+        Filtra(New Date(ano - 1, mes, 15), dia, mun)
+        nav.Clica("bt_pesquisar")
+        linha = LinhaDe(nav.Html, "TESTE RELATORIO 1")
+        Assert.Equal({"0", "2", "2"}, {linha(1), linha(13), linha(14)})
 
         Exporta("TESTE RELATORIO 1", ">TOTAL<")
         Assert.DoesNotContain("zTOTAL", nav.Html)
@@ -230,6 +240,9 @@ Public Class RelatoriosTests
             rd.Read()
             Assert.Equal(2, CInt(rd("Qtd")))
         End Using
+        ' By month, one Qtd/Tempo pair for a single month and four for October to January.
+        Assert.Equal(2, Classes.Relatorio.TempoResposta(1, dia, dia, "0", True).Columns.Count)
+        Assert.Equal(8, Classes.Relatorio.TempoResposta(1, New Date(ano, 10, 1), New Date(ano + 1, 1, 31), "0", True).Columns.Count)
 
         Exporta("10_Qt", "10_T", "3m00s")
     End Sub
@@ -252,8 +265,9 @@ Public Class RelatoriosTests
         Assert.Matches("<option selected=""selected"" value=""0"">TODOS</option>", nav.Html)
         Assert.Contains("<option value=""" & mun & """>", nav.Html)
 
-        ' Ten days from the last four of the month before: day 2 of the month is the 6th column.
+        ' Fifteen days from the last four of the month before: day 2 of the month is the 6th column.
         nav.Clica("bt_pesquisar", Navegador.Campos("rd_dateType", "dia", "dd_municipio", mun.ToString))
+        Assert.Equal(31, LinhaDe(nav.Html, "TR TARM").Length)
         Assert.Equal({"2", "1m00s"}, LinhaDe(nav.Html, "TR TARM").Skip(11).Take(2).ToArray())
         Assert.Equal({"2", "3m00s"}, LinhaDe(nav.Html, "TR Chegada Local").Skip(11).Take(2).ToArray())
         Assert.Equal({"", ""}, LinhaDe(nav.Html, "TR Chegada Destino").Skip(11).Take(2).ToArray())
@@ -278,6 +292,7 @@ Public Class RelatoriosTests
         nav.Clica("bt_pesquisar", Navegador.Campos("tx_ocorencia", id.ToString.Substring(6), "dd_municipio", mun.ToString))
         Dim linhas = Grade(nav.Html)
         Assert.Equal(2, linhas.Count)
+        Assert.Contains("Período de " & t0.ToString("dd/MM/yyyy") & " à " & t0.ToString("dd/MM/yyyy"), nav.Texto)
         Assert.Equal({id.ToString, t0.ToString("dd/MM/yyyy HH:mm:ss"), t0.AddMinutes(1).ToString("dd/MM/yyyy HH:mm:ss")}, linhas(1).Take(3).ToArray())
         Assert.Equal(t0.AddMinutes(6).ToString("dd/MM/yyyy HH:mm:ss"), linhas(1)(Array.IndexOf(linhas(0), "Chegada ao Local")))
         ' The quoted list the other reports take finds both of the day.

@@ -465,8 +465,9 @@ Public Class Relatorio
         Dim dias As Integer = DiasEntreDatas(DtInicial, DtFinal)
         Dim instring As String = String.Empty
 
-        ' Columns test only the day, month or year part of OCORRENCIAFINALDT; the caller's date
-        ' range is what ties each number to one period.
+        ' Columns test only the day, month or year part of OCORRENCIAFINALDT (a month of a period
+        ' that crosses a year tests its year too); the caller's date range is what ties each
+        ' number to one period.
         If dias <= 30 Then
             If DtInicial.Month <> DtFinal.Month Then
                 'Monta os nome das colunas diasa entre Dias ou Meses de Meses diferentes
@@ -510,16 +511,16 @@ Public Class Relatorio
                 ' Crossing a year gives the start month to DEZ, then JAN to the end month.
                 ' Example: 15/10/2023 to 20/02/2024 gives OUT, NOV, DEZ, JAN, FEV.
                 For I = mesInicial To 12
-                    instring = instring & " SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & "  THEN 1 ELSE 0 END) '" & FormataMes(I) & "', "
+                    instring = instring & " SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & " AND DATEPART(YEAR, OCORRENCIAFINALDT) = " & anoInicial & "  THEN 1 ELSE 0 END) '" & FormataMes(I) & "', "
                 Next
                 For I = 1 To mesFinal
-                    instring = instring & " SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & "  THEN 1 ELSE 0 END) '" & FormataMes(I) & "', "
+                    instring = instring & " SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & " AND DATEPART(YEAR, OCORRENCIAFINALDT) = " & anoFinal & "  THEN 1 ELSE 0 END) '" & FormataMes(I) & "', "
                 Next
                 For I = mesInicial To 12
-                    instring = instring & " SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & "  THEN 1 ELSE 0 END) + "
+                    instring = instring & " SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & " AND DATEPART(YEAR, OCORRENCIAFINALDT) = " & anoInicial & "  THEN 1 ELSE 0 END) + "
                 Next
                 For I = 1 To mesFinal
-                    instring = instring & " + SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & "  THEN 1 ELSE 0 END) "
+                    instring = instring & " + SUM(CASE WHEN DATEPART(MONTH, OCORRENCIAFINALDT) = " & I & " AND DATEPART(YEAR, OCORRENCIAFINALDT) = " & anoFinal & "  THEN 1 ELSE 0 END) "
                 Next
                 instring = instring & " AS TOTAL "
             Else
@@ -596,11 +597,11 @@ Public Class Relatorio
 
         If isMes Then
             c = dataini
-            If dataini < datafim Then
+            If dataini <= datafim Then
                 cInicio = dataini
                 cFinal = datafim
             Else
-                cFinal = (dataini - (datafim + 1))
+                cFinal = 12 - dataini + datafim + 1
                 cInicio = 1
             End If
             For I = cInicio To cFinal
@@ -633,7 +634,7 @@ Public Class Relatorio
                 cInicio = diaini
                 cFinal = diafim
             Else
-                cFinal = 15
+                cFinal = (DtFinal.Date - DtInicial.Date).Days + 1
                 cInicio = 1
             End If
             For I = cInicio To cFinal
@@ -745,11 +746,11 @@ Public Class Relatorio
 
             If isMes Then
                 c = dataini
-                If dataini < datafim Then
+                If dataini <= datafim Then
                     cInicio = dataini
                     cFinal = datafim
                 Else
-                    cFinal = (dataini - (datafim + 1))
+                    cFinal = 12 - dataini + datafim + 1
                     cInicio = 1
                 End If
                 For I = cInicio To cFinal
@@ -783,7 +784,7 @@ Public Class Relatorio
                     cInicio = diaini
                     cFinal = diafim
                 Else
-                    cFinal = 10
+                    cFinal = (DtFinal.Date - DtInicial.Date).Days + 1
                     cInicio = 1
                 End If
                 For I = cInicio To cFinal
