@@ -270,15 +270,15 @@ Public Class RelatGeral_Ocorrencia
                 TR1.Cells.Add(TD1)
                 TR1.Style.Add("HEIGHT", "18px")
                 tblApoio.Rows.Add(TR1)
-                Dim TR2 = New TableRow
                 Dim TC1 = New TableCell
-                Dim TC2 = New TableCell
                 Dim b As Boolean = True
                 ' Even indexes (0, 2, 4) take the first branch and odd indexes take the second,
                 ' alternating the row background.
                 For iApoio As Integer = 0 To ds.Tables("Apoio").Rows.Count - 1
                     If b = True Then
                         b = False
+                        Dim TR2 = New TableRow
+                        Dim TC2 = New TableCell
                         ' DT_SOLIC is printed with ToString, so its format follows the server's
                         ' current culture, unlike the fixed dd/MM/yyyy HH:mm:ss used for the
                         ' occurrence date. The same holds for every timestamp printed in the

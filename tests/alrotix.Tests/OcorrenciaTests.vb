@@ -217,11 +217,17 @@ Public Class OcorrenciaTests
         ' Neither the requester (Completa) nor the victim has a street type.
         Banco.Executa("UPDATE Vitimas SET Logradouro = 'DOS LIRIOS', Numero = '20' WHERE VitimaID = @v", "@v", vitima)
         Dim motivo = CStr(Banco.Valor("SELECT MotivoDS FROM Motivo m JOIN Ocorrencia o ON o.MotivoID = m.MotivoID WHERE o.OcorrenciaID = @id", "@id", id))
+        ' Three support requests, each printed in a row of its own.
+        Dim apoios = {"APOIO UM", "APOIO DOIS", "APOIO TRES"}
+        For Each apoio In apoios
+            Banco.Executa("INSERT INTO ocorrencia_apoio_solicitado (APOIOCD, OcorrenciaID, REGISTROST, APOIODTHR) VALUES (@a, @id, 1, GETDATE())",
+                          "@a", Ocorrencias.CriaItem("tb_apoio_solicitado", "APOIODS", apoio), "@id", id)
+        Next
 
         Operadores.Entra(nav, apelido)
         nav.Abre("RelatGeral_Ocorrencia.aspx?OcorrenciaID=" & id)
         Assert.Equal(200, nav.Status)
-        For Each texto In {"Nº Ocorrência: " & id, dia.AddHours(8).ToString("dd/MM/yyyy"), "SOLICITANTE TESTE", motivo, "DAS FLORES", "VITIMA TESTE", "DOS LIRIOS"}
+        For Each texto In {"Nº Ocorrência: " & id, dia.AddHours(8).ToString("dd/MM/yyyy"), "SOLICITANTE TESTE", motivo, "DAS FLORES", "VITIMA TESTE", "DOS LIRIOS"}.Concat(apoios)
             Assert.Contains(texto, nav.Texto)
         Next
     End Sub
